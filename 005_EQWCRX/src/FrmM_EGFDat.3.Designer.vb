@@ -1,0 +1,4 @@
+Partial Class FrmM_EGFDat
+    Inherits System.Windows.Forms.Form
+
+End Class
