@@ -86,7 +86,7 @@ namespace JalvoRia.Xlsx
 		internal XlsxDeleteTable deleteTable = new XlsxDeleteTable();
 		public CT_Types() {
 		}
-		public CT_Types( XlsxNode node, XlsxBase p )
+		public CT_Types( XlsxNode node, XlsxBase p = null )
 		{
 			this.SetParent( p );
 			this.GetElementData( node );
@@ -131,7 +131,7 @@ namespace JalvoRia.Xlsx
 			}
 			return true;
 		}
-		internal override bool SetElementData( XlsxBase.DOMPARAM domParam, XlsxElement baseElement )
+		internal override bool SetElementData( DOMPARAM domParam, XlsxElement baseElement )
 		{
 			if ( ! this.modify ) {
 				return true;

@@ -52,7 +52,7 @@ namespace JalvoRia.Xlsx
 						this.GET_ELEMNTDATA_MACRO_ATTRIBUTES( ref a, attr );
 						continue;
 					case "i":
-						this.GET_ELEMNTDATA_MACRO_ATTRIBUTES( ref i, attr );
+						this.GET_ELEMNTDATA_MACRO_ATTRIBUTES( ref this.i, attr );
 						continue;
 					case "l":
 						this.GET_ELEMNTDATA_MACRO_ATTRIBUTES( ref l, attr );
@@ -137,7 +137,7 @@ namespace JalvoRia.Xlsx
 			return true;
 		}
 
-		internal override bool SetElementData(  XlsxBase.DOMPARAM domParam, XlsxElement baseElement )
+		internal override bool SetElementData(  DOMPARAM domParam, XlsxElement baseElement )
 		{
 			if ( ! this.modify ) {
 				return true;

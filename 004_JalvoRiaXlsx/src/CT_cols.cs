@@ -235,7 +235,7 @@ namespace JalvoRia.Xlsx
                     switch (reader.Name)
                     {
                         case "count":
-                            GET_ELEMNTDATA_MACRO_ATTRIBUTES(ref count, reader);
+                            GET_ELEMNTDATA_MACRO_ATTRIBUTES(ref this.count, reader);
                             break;
                         case "manualBreakCount":
                             GET_ELEMNTDATA_MACRO_ATTRIBUTES(ref manualBreakCount, reader);

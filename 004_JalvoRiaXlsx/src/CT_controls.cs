@@ -3,10 +3,6 @@ namespace JalvoRia.Xlsx
 	using System;
 	using System.Xml;
 	
-	using JalvoRia.ExcelCreator.Shared;
-	using JalvoRia.ExcelCreator.Shared.X2007.Xlsx;
-	using JalvoRia.Xlsx.EnumTypes;
-	using JalvoRia.Xlsx.DataTypes;
 
     /// <summary>
     /// Holds one alternate-content block. The from and to anchor positions go into their own

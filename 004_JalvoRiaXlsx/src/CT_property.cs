@@ -94,7 +94,7 @@ namespace JalvoRia.Xlsx
 			}
 			return true;
 		}
-		internal override bool SetElementData( XlsxBase.DOMPARAM domParam, XlsxElement baseElement )
+		internal override bool SetElementData( DOMPARAM domParam, XlsxElement baseElement )
 		{
 			if ( ! this.modify ) {
 				// When unmodified, the children are written as read, without copying tag and txt
@@ -167,7 +167,7 @@ namespace JalvoRia.Xlsx
 			}
 			return true;
 		}
-		internal override bool SetElementData( XlsxBase.DOMPARAM domParam, XlsxElement baseElement )
+		internal override bool SetElementData( DOMPARAM domParam, XlsxElement baseElement )
 		{
 			// Writes nothing unless something has been modified.
 			if ( !this.modify ) {

@@ -251,7 +251,7 @@ namespace JalvoRia.Xlsx
 		/// </summary>
 		/// <param name="node">base node</param>
 		/// <param name="p">parent node</param>
-		public CT_workbook( XlsxNode node, XlsxBase p ) : base()
+		public CT_workbook( XlsxNode node, XlsxBase p = null ) : base()
 		{
 			SetParent( p, null );
 			GetElementData( node );

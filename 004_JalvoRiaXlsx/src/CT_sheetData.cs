@@ -467,7 +467,7 @@ namespace JalvoRia.Xlsx
                 }
 
                 // A cell counts as data when it has a value mode or a non-empty v text.
-                if (cell.vMode != CT_c.E_vMode.None || (cell.v != null && cell.v.nodeValue.Length > 0))
+                if (cell.vMode != (short)CELLVMODE.NONE || (cell.v != null && cell.v.nodeValue.Length > 0))
                 {//有効なセル
                     max_y = from_y;
                     if (xOnly)

@@ -1,6 +1,5 @@
 using System.Xml;
 using JalvoRia.ExcelCreator;
-using JalvoRia.ExcelCreator.Drawing;
 
 namespace JalvoRia.Xlsx
 {

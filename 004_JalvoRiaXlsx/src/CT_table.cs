@@ -189,7 +189,7 @@ namespace JalvoRia.Xlsx
 
 		public CT_table() {
 		}
-		public CT_table( XlsxNode node, XlsxBase p )
+		public CT_table( XlsxNode node, XlsxBase p = null )
 		{
 			this.SetParent( p );
 			this.GetElementData( node );

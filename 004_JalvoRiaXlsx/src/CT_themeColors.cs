@@ -1,5 +1,3 @@
-using ExcelCreator;
-using ExcelCreator.Internal;
 
 namespace JalvoRia.Xlsx
 {

@@ -1,5 +1,5 @@
 using System.Xml;
-using ExcelCreator;
+using JalvoRia.ExcelCreator;
 
 namespace JalvoRia.Xlsx
 {

@@ -213,7 +213,7 @@ namespace JalvoRia.Xlsx
             return -1;
         }
 
-        internal bool AppendDefaultNodeList(XlsxNode node, XlsxBase cc, int insertPosition = -1, bool insertNext = false)
+        internal bool AppendDefaultNodeList(XlsxNode node, XlsxBase cc = null, int insertPosition = -1, bool insertNext = false)
         {
             var newNode = new XlsxBase(node, this);
 
@@ -251,7 +251,7 @@ namespace JalvoRia.Xlsx
             }
             return true;
         }
-        internal bool AppendDefaultNodeListXml(XmlReader reader, XlsxBase cc, int insertPosition = -1, bool insertNext = false)
+        internal bool AppendDefaultNodeListXml(XmlReader reader, XlsxBase cc = null, int insertPosition = -1, bool insertNext = false)
         {
             var newNode = new XlsxBase(reader, this);
 
@@ -748,12 +748,12 @@ namespace JalvoRia.Xlsx
             return child;
         }
 
-        internal override int AddChild(XlsxBase child, int insertPosition, IList<XlsxBase> items)
+        internal override int AddChild(XlsxBase child, int insertPosition = -1, IList<XlsxBase> items = null)
         {
             return base.AddChild(child, insertPosition, items != null ? items : mainNodeList);
         }
 
-        internal override int SortedAddChild(XlsxBase child, IList<XlsxBase> items)
+        internal override int SortedAddChild(XlsxBase child, IList<XlsxBase> items = null)
         {
             return base.SortedAddChild(child, items != null ? items : mainNodeList);
         }
@@ -789,7 +789,7 @@ namespace JalvoRia.Xlsx
             return true;
         }
 
-        internal int BinarySearch(XlsxBase child, SearchMode searchMode, IList<XlsxBase> items)
+        internal int BinarySearch(XlsxBase child, SearchMode searchMode, IList<XlsxBase> items = null)
         {
             return base.BinarySearch(child, searchMode, items != null ? items : mainNodeList);
         }

@@ -82,9 +82,9 @@ namespace JalvoRia.Xlsx
 		/// コンストラクタ
 		/// </summary>
 		/// <param name="node"></param>
-		public XlsxNodeList( XmlElement node )
+		public XlsxNodeList( XmlNode node )
 		{
-			Attach( node );
+			Attach( node as XmlElement );
 		}
 
 		/// <summary>
@@ -127,7 +127,7 @@ namespace JalvoRia.Xlsx
 		/// <param name="itemNo"></param>
 		/// <param name="needTestValue"></param>
 		/// <returns></returns>
-		public bool GetItem( int itemNo, bool needTestValue )
+		public bool GetItem( int itemNo, bool needTestValue = false )
 		{
 			// An itemNo equal to length passes this check. Item then returns null, which is
 			// rejected below.

@@ -1,5 +1,4 @@
 using System;
-using ExcelCreator.Shared;
 
 
 namespace JalvoRia.Xlsx

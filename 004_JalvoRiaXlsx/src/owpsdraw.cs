@@ -1,7 +1,7 @@
 using System.Drawing.Drawing2D;
 using System.Drawing.Imaging;
 using System.Xml;
-using ExcelCreator;
+using JalvoRia.ExcelCreator;
 namespace JalvoRia.Xlsx
 {
     internal partial class CT_r : XlsxBase

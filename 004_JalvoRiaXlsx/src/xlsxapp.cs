@@ -313,7 +313,7 @@ namespace JalvoRia.Xlsx
 		}
 
 		//Loadコンストラクタ
-		public CT_Relationships(XlsxNode node, XlsxBase p)
+		public CT_Relationships(XlsxNode node, XlsxBase p = null)
 		{
 			SetParent(p, null);
 			GetElementData(node);

@@ -16,7 +16,7 @@ namespace JalvoRia.ExcelCreator.Xlsx
 				return;
 
 			// Editing is refused when the workbook was opened for reading.
-			if (this.streamMode == JalvoRia.ExcelCreator.Xlsx.StreamMode.Read)
+			if (this.streamMode == StreamMode.Read)
 			{
 				SetError(ErrorNo.InvalidReadWrite);
 				return;
@@ -66,7 +66,7 @@ namespace JalvoRia.ExcelCreator.Xlsx
 			if (this.IsValid() == false)	// 유효 중입
 				return;
 
-			if (this.streamMode == JalvoRia.ExcelCreator.Xlsx.StreamMode.Read)
+			if (this.streamMode == StreamMode.Read)
 			{
 				SetError(ErrorNo.InvalidReadWrite);
 				return;
@@ -102,7 +102,7 @@ namespace JalvoRia.ExcelCreator.Xlsx
 			if (this.IsValid() == false)	// 유효 중입
 				return;
 
-			if (this.streamMode == JalvoRia.ExcelCreator.Xlsx.StreamMode.Read)
+			if (this.streamMode == StreamMode.Read)
 			{
 				SetError(ErrorNo.InvalidReadWrite);
 				return;

@@ -228,7 +228,7 @@ namespace JalvoRia.ExcelCreator.Xlsx
 
     //  ブック情報, A1形式文字列
     // ,  変数名アドレス文字列出力
-    Rectangle CellToPosition(XlsxBookData bookData, string cell, out string nextCell, out string varCell)
+    Rectangle CellToPosition(XlsxBookData bookData, string cell, ref string nextCell, ref string varCell)
     {
       nextCell = string.Empty;
       varCell = string.Empty;
@@ -428,9 +428,9 @@ namespace JalvoRia.ExcelCreator.Xlsx
 
 		  string pCell = cellString;
 
-		  string nextCell;
-		  string varCell;
-		  Rectangle cellScope = CellToPosition(bookData, pCell, out nextCell, out varCell);
+		  string nextCell = null;
+		  string varCell = null;
+		  Rectangle cellScope = CellToPosition(bookData, pCell, ref nextCell, ref varCell);
 		  if(!String.IsNullOrEmpty(varCell)) {
         // 変数名指定なら
 			  // 位置の特定を、変数名情報から行う
@@ -468,7 +468,7 @@ namespace JalvoRia.ExcelCreator.Xlsx
 
 		  string nextCell = null;
 		  string varCell = null;
-		  cellScope = CellToPosition(bookData, pCell, out nextCell, out varCell);
+		  cellScope = CellToPosition(bookData, pCell, ref nextCell, ref varCell);
 		  // An unresolved address falls back to the current position.
 		  if(cellScope.X == -1 || cellScope.Y == -1) {
 			  Int32 curX = 0;
@@ -519,7 +519,7 @@ namespace JalvoRia.ExcelCreator.Xlsx
       do
       {
         // 動的な位置の指定を抜き取る
-        Rectangle cellScope = CellToPosition(xlsxBookInfo.xlsxBookData, pCell, out nextCell, out varCell);
+        Rectangle cellScope = CellToPosition(xlsxBookInfo.xlsxBookData, pCell, ref nextCell, ref varCell);
 			  if(cellStyles == CellStyles.MergeCells) {
 				  // Merging needs an explicit range of more than one cell. A single address still
 				  // has Width -1 at this point.
@@ -889,7 +889,7 @@ namespace JalvoRia.ExcelCreator.Xlsx
       do
       {
 			  // 動的な位置の指定を抜き取る
-        Rectangle cellScope = CellToPosition(xlsxBookInfo.xlsxBookData, pCell, out nextCell, out varCell);
+        Rectangle cellScope = CellToPosition(xlsxBookInfo.xlsxBookData, pCell, ref nextCell, ref varCell);
 			  // A single address becomes a one-cell range before either branch uses it.
 			  if(cellScope.Height == -1) {
 				  cellScope.Height = cellScope.Y;
@@ -1014,7 +1014,7 @@ namespace JalvoRia.ExcelCreator.Xlsx
       borderDefine.styleNo = GetLineType((Int32)borderStyle) + 1;
       do
       {
-        Rectangle cellScope = CellToPosition(xlsxBookInfo.xlsxBookData, pCell, out nextCell, out varCell);
+        Rectangle cellScope = CellToPosition(xlsxBookInfo.xlsxBookData, pCell, ref nextCell, ref varCell);
 			  // 変数名指定なら
 			  if(!String.IsNullOrEmpty(varCell)) {
 				  Int32 varIndex = -1;

@@ -3,7 +3,6 @@ using System.IO;
 using System.Collections.Generic;
 using System.Drawing;
 using Drawing = System.Drawing;
-using EXCELCREATOR_SHARED;
 using JalvoRia.Xlsx;
 
 namespace JalvoRia.ExcelCreator.Xlsx {
