@@ -21,10 +21,15 @@ namespace JalvoRia.ExcelCreator.Xlsx {
 		/// failed open leaves the handle zero.
 		/// </summary>
 		public Hdc(string printerName) {
-			if ((printerName == null) || (printerName.Length == 0))
-				hdc = CreateDC("DISPLAY", null, null, IntPtr.Zero);
-			if (hdc == IntPtr.Zero)
-				hdc = CreateDC(null, printerName, null, IntPtr.Zero);
+			try {
+				if ((printerName == null) || (printerName.Length == 0))
+					hdc = CreateDC("DISPLAY", null, null, IntPtr.Zero);
+				if (hdc == IntPtr.Zero)
+					hdc = CreateDC(null, printerName, null, IntPtr.Zero);
+			}
+			catch (Exception e) when (e is DllNotFoundException || e is EntryPointNotFoundException) {
+				hdc = Gdi32StandIn.CreateDC("DISPLAY", null, null, IntPtr.Zero);
+			}
 		}// Hdc constructor
 
 		/// <summary>
@@ -65,7 +70,7 @@ namespace JalvoRia.ExcelCreator.Xlsx {
 		/// </summary>
 		public void Release() {
 			if (hdc != (IntPtr)0) {
-				DeleteDC(hdc);
+				if (!Gdi32StandIn.DeleteDC(hdc)) DeleteDC(hdc);
 			}
 			hdc = (IntPtr)0;
 		}// Release

@@ -6,6 +6,7 @@ using System.Windows.Forms;
 using PDFObject = JalvoRia.PDF.Objects;
 
 namespace JalvoRia.ExcelCreator.Xlsx {
+	using FontStyle = System.Drawing.FontStyle;
 	/// <summary>
 	/// The PDFCreator class converts an Excel document to a PDF document.
 	/// </summary>

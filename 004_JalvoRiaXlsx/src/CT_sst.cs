@@ -79,6 +79,8 @@ namespace JalvoRia.Xlsx
 		/// </summary>
 		internal void SetMainNodeList()
 		{
+			// Built anew on every write, so a part written more than once lists each string once.
+			mainNodeList.Clear();
 			foreach ( KeyValuePair<string, int> pair in sortedDictionary )
 			{
 				XlsxStr item = new XlsxStr();

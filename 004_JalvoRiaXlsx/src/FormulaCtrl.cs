@@ -37,7 +37,9 @@ namespace JalvoRia.Xlsx
 
         private List<object> tokens = new List<object>();
         private XlsxBookData bookData = null;
+        private XlsxSheetData ownSheetData = null;
         private int ownSheetId = -1;
+        private bool ownSheetSet = false;
 
         /// <summary>
         /// One reference of the formula.
@@ -46,7 +48,8 @@ namespace JalvoRia.Xlsx
         {
             internal string prefix = "";    // sheet part as written, with its '!' ("" for none)
             internal string sheetName;       // sheet name (unquoted), null for none
-            internal int sheetId = -1;       // sheetId of the named sheet, -1 none, -2 unknown/external
+            internal int sheetId = -3;       // sheetId of the named sheet, -3 not looked up yet, -2 unknown
+            internal bool external;          // other book or several sheets: never moved
             internal bool renamed;           // sheet renamed or changed: prefix is rebuilt
             internal int sx = -1, sy = -1, ex = -1, ey = -1;
             internal bool sxAbs, syAbs, exAbs, eyAbs;
@@ -69,8 +72,12 @@ namespace JalvoRia.Xlsx
             tokens = new List<object>();
             isModify = false;
             error = false;
-            this.bookData = bookData != null ? bookData : (sheetData != null ? sheetData.xlsxBookData : null);
-            ownSheetId = (sheetData != null && sheetData.worksheet != null) ? sheetData.worksheet.ownSheetIndex : -1;
+            // The sheet and the book are looked up when they are used: while a book is loaded,
+            // the worksheet and the sheet list may not be complete yet.
+            this.bookData = bookData;
+            ownSheetData = sheetData;
+            ownSheetId = -1;
+            ownSheetSet = false;
             if (string.IsNullOrEmpty(formula))
             {
                 return true;
@@ -166,7 +173,7 @@ namespace JalvoRia.Xlsx
                             FlushText(text);
                             r.prefix = formula.Substring(pos, wordEnd + 1 - pos);
                             r.sheetName = null;
-                            r.sheetId = -2;
+                            r.sheetId = -2; r.external = true;
                             tokens.Add(r);
                             pos = refEnd;
                             continue;
@@ -209,7 +216,7 @@ namespace JalvoRia.Xlsx
                                 FlushText(text);
                                 r.prefix = formula.Substring(pos, w2 + 1 - pos);
                                 r.sheetName = null;
-                                r.sheetId = -2;
+                                r.sheetId = -2; r.external = true;
                                 tokens.Add(r);
                                 pos = refEnd;
                                 continue;
@@ -257,15 +264,45 @@ namespace JalvoRia.Xlsx
         {
             r.prefix = prefix;
             r.sheetName = name;
-            r.sheetId = -2;
-            if (bookData != null && name.IndexOf(':') < 0)
+            r.sheetId = -3;
+            r.external = name.IndexOf(':') >= 0;
+        }
+
+        private XlsxBookData Book()
+        {
+            if (bookData != null) return bookData;
+            return ownSheetData != null ? ownSheetData.xlsxBookData : null;
+        }
+
+        private int OwnSheetId()
+        {
+            if (ownSheetSet) return ownSheetId;
+            if (ownSheetData != null && ownSheetData.worksheet != null) return ownSheetData.worksheet.ownSheetIndex;
+            return -1;
+        }
+
+        /// <summary>
+        /// sheetId of the sheet a reference points into: the formula's own sheet when it names
+        /// none, -2 when the named sheet is not in the book (or the reference is external).
+        /// </summary>
+        private int SheetIdOf(FormulaRef r)
+        {
+            if (r.external) return -2;
+            if (r.sheetName == null) return OwnSheetId();
+            if (r.sheetId == -3 || r.sheetId == -2)
             {
-                XlsxSheetData sheet = bookData.SelectSheet(name);
-                if (sheet != null && sheet.worksheet != null)
+                XlsxBookData book = Book();
+                XlsxSheetData sheet = book != null ? book.SelectSheet(r.sheetName) : null;
+                if (sheet != null && sheet.worksheet != null && sheet.worksheet.ownSheetIndex >= 0)
                 {
                     r.sheetId = sheet.worksheet.ownSheetIndex;
                 }
+                else
+                {
+                    return -2;
+                }
             }
+            return r.sheetId;
         }
 
         /// <summary>
@@ -411,7 +448,8 @@ namespace JalvoRia.Xlsx
             {
                 return r.prefix;
             }
-            XlsxSheetData sheet = bookData != null ? bookData.SelectSheetBySheetId(r.sheetId) : null;
+            XlsxBookData book = Book();
+            XlsxSheetData sheet = book != null ? book.SelectSheetBySheetId(r.sheetId) : null;
             if (sheet == null)
             {
                 error = true;
@@ -517,7 +555,7 @@ namespace JalvoRia.Xlsx
                     deletedCount++;
                     continue;
                 }
-                int refSheet = r.sheetName != null || r.sheetId == -2 ? r.sheetId : ownSheetId;
+                int refSheet = SheetIdOf(r);
                 if (absoluteChange && (refSheet < 0 || refSheet != targetSheetId))
                 {
                     continue;
@@ -552,7 +590,7 @@ namespace JalvoRia.Xlsx
             foreach (object token in tokens)
             {
                 FormulaRef r = token as FormulaRef;
-                if (r != null && r.sheetName != null && r.sheetId >= 0 && r.sheetId == targetSheetId)
+                if (r != null && r.sheetName != null && !r.external && SheetIdOf(r) == targetSheetId && targetSheetId >= 0)
                 {
                     r.renamed = true;
                     found = true;
@@ -575,7 +613,7 @@ namespace JalvoRia.Xlsx
             foreach (object token in tokens)
             {
                 FormulaRef r = token as FormulaRef;
-                if (r != null && r.sheetName != null && r.sheetId == -2 && r.sheetName.IndexOf(':') < 0 && !r.prefix.StartsWith("["))
+                if (r != null && r.sheetName != null && !r.external && SheetIdOf(r) == -2)
                 {
                     r.prefix = sheetNameText + "!";
                     found = true;
@@ -597,16 +635,17 @@ namespace JalvoRia.Xlsx
             foreach (object token in tokens)
             {
                 FormulaRef r = token as FormulaRef;
-                if (r != null && r.sheetName != null && r.sheetId >= 0 && r.sheetId == oldSheetId)
+                if (r != null && r.sheetName != null && !r.external && SheetIdOf(r) == oldSheetId && oldSheetId >= 0)
                 {
                     r.sheetId = newSheetId;
                     r.renamed = true;
                     found = true;
                 }
             }
-            if (ownSheetId == oldSheetId)
+            if (OwnSheetId() == oldSheetId)
             {
                 ownSheetId = newSheetId;
+                ownSheetSet = true;
             }
             if (found)
             {
@@ -746,7 +785,7 @@ namespace JalvoRia.Xlsx
 
         private int SheetOf(FormulaRef r)
         {
-            return r.sheetName != null || r.sheetId == -2 ? r.sheetId : ownSheetId;
+            return SheetIdOf(r);
         }
 
         /// <summary>
@@ -810,8 +849,9 @@ namespace JalvoRia.Xlsx
             {
                 r.sheetId = sheetNo;
                 r.sheetName = "";
+                r.external = false;
                 r.renamed = true;
-                if (sheetNo == ownSheetId && ownSheetId >= 0 && areaNo >= 0 && r.prefix.Length == 0)
+                if (sheetNo == OwnSheetId() && sheetNo >= 0 && areaNo >= 0 && r.prefix.Length == 0)
                 {
                     r.sheetName = null;
                     r.renamed = false;

@@ -168,6 +168,23 @@ namespace JalvoRia.Xlsx
                 }
             }
 
+            // A name that is already listed (a copied row or cell learning its own r, a cell's r
+            // moved by a shift) is not added twice: the given object takes the listed one's place,
+            // so later changes to it are written.
+            for (i = 0, count = attributeList.Count; i < count; ++i)
+            {
+                if (string.Compare(name, attributeList[i].name) == 0)
+                {
+                    if (customAttr != null)
+                    {
+                        customAttr.name = name;
+                        attributeList[i] = customAttr;
+                    }
+                    if (value != null) attributeList[i].value = value;
+                    return true;
+                }
+            }
+
             var attr = customAttr != null ? customAttr : new XlsxBaseAttr();
 
             attr.name = name;
@@ -460,7 +477,8 @@ namespace JalvoRia.Xlsx
                     retVal = SetDefaultElementData(xml, namespaceURI);
                 }
             }
-            catch
+            catch (System.Exception dbgEx) { System.Console.Error.WriteLine("DBGL3 " + dbgEx); return false; }
+            if (false)
             {
                 return false;
             }

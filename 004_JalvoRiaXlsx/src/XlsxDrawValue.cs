@@ -85,11 +85,10 @@ namespace JalvoRia.Xlsx
     }
 
     /// <summary>
-    /// Theme reference of a shape style (a:lnRef, a:fillRef, ...): idx and its scheme colour.
+    /// Theme reference of a shape style (a:lnRef, a:fillRef): its scheme colour index.
     /// </summary>
     internal class XlsxDrawStyleRef
     {
-        internal int idx;
         internal int schemeClr_val;
     }
 
@@ -100,8 +99,6 @@ namespace JalvoRia.Xlsx
     {
         internal XlsxDrawStyleRef lnRef = new XlsxDrawStyleRef();
         internal XlsxDrawStyleRef fillRef = new XlsxDrawStyleRef();
-        internal XlsxDrawStyleRef effectRef = new XlsxDrawStyleRef();
-        internal XlsxDrawStyleRef fontRef = new XlsxDrawStyleRef();
     }
 
     /// <summary>
@@ -109,7 +106,6 @@ namespace JalvoRia.Xlsx
     /// </summary>
     internal class XlsxDrawGd
     {
-        internal string name;
         internal string fmla;
     }
 
@@ -191,7 +187,6 @@ namespace JalvoRia.Xlsx
         internal XlsxDrawType DrawType = XlsxDrawType.None;
         internal int ShapeType;
         internal int id;
-        internal string name;
         internal string fileName;
 
         internal XlsxDrawPos from = new XlsxDrawPos();
@@ -228,10 +223,5 @@ namespace JalvoRia.Xlsx
         /// </summary>
         internal byte[] pEntry;
         internal int dwSize;
-
-        /// <summary>
-        /// The anchor element this value was read from.
-        /// </summary>
-        internal XlsxBase anchor;
     }
 }

@@ -180,7 +180,6 @@ namespace JalvoRia.Xlsx
                 return false;
             }
             XlsxDrawValue drawValue = new XlsxDrawValue();
-            drawValue.anchor = anchor;
             ReadPos(anchor.from, drawValue.from);
             ReadPos(anchor.to, drawValue.to);
 
@@ -264,7 +263,6 @@ namespace JalvoRia.Xlsx
                 return;
             }
             drawValue.id = AttrInt(cNvPr.id);
-            drawValue.name = AttrString(cNvPr.name);
         }
 
         private static void ReadColor(CT_schemeClr clr, bool isScheme, XlsxDrawSolidFill fill)
@@ -335,7 +333,6 @@ namespace JalvoRia.Xlsx
                         CT_gd gd = spPr.prstGeom.avLst.mainNodeList[i] as CT_gd;
                         if (gd == null) continue;
                         XlsxDrawGd drawGd = new XlsxDrawGd();
-                        drawGd.name = AttrString(gd.name);
                         drawGd.fmla = AttrString(gd.fmla);
                         if (drawGd.fmla == null) drawGd.fmla = "";
                         drawValue.avLst.gd.Add(drawGd);
@@ -373,7 +370,6 @@ namespace JalvoRia.Xlsx
             {
                 return;
             }
-            value.idx = AttrInt(styleRef.idx);
             if (styleRef.schemeClr != null && XlsxBaseAttr.IsValid(styleRef.schemeClr.val))
             {
                 value.schemeClr_val = Math.Max(0, ST_SchemeColorVal.GetIndex(styleRef.schemeClr.val.value));
@@ -388,8 +384,6 @@ namespace JalvoRia.Xlsx
             }
             ReadStyleRef(style.lnRef, drawValue.style.lnRef);
             ReadStyleRef(style.fillRef, drawValue.style.fillRef);
-            ReadStyleRef(style.effectRef, drawValue.style.effectRef);
-            ReadStyleRef(style.fontRef, drawValue.style.fontRef);
         }
 
         private static void ReadTxBody(CT_txBody body, XlsxDrawTxBody txBody)

@@ -883,9 +883,9 @@ namespace JalvoRia.Xlsx
 			int ambumb;
 			ambumb = obj1.internalLocalSheetId - obj2.internalLocalSheetId;
 			if (ambumb != 0) return ambumb;
-			// The name comparison is case-sensitive (ignoreCase is false), so "Abc" and "abc" are
-			// separate keys.
-			return String.Compare(obj1.name.value, obj2.name.value, false); //大文字小文字を無視して比較する場合、この部分で比較します
+			// Names are compared ignoring case, as the spreadsheet does: CellToPosition looks a
+			// name up in upper case, so "Total" is found as "TOTAL".
+			return String.Compare(obj1.name.value, obj2.name.value, true); //大文字小文字を無視して比較する場合、この部分で比較します
 		}
 
 		/// <summary>

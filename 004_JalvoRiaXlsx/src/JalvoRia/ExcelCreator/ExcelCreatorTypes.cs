@@ -92,7 +92,10 @@ namespace JalvoRia.ExcelCreator
         Streaming,
         STREAMING,
         TrueStreamMode,
-        mm1,
+        /// <summary>The in-memory mode under the name the cell writer tests (CT_c.WriteValue):
+        /// a value written there first clears the cell's old value, formula and type, and a
+        /// formula is entered in the calculation chain.</summary>
+        mm1 = OutputMode,
     }
 
     /// <summary>Style of one cell (see XlsxCore.GetAttr).</summary>
