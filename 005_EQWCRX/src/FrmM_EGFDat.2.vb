@@ -258,7 +258,7 @@ Partial Public Class FrmM_EGFDat
         Dim FullPath As String = ""
 
         If FILE_IO_Gf.File_Open_Gf(0, 0, MGF.EFc(0), "", FullPath) = 0 Then
-            I_Data_File_Path(1) = FullPath
+            m_EGF.I_Data_File_Path(1) = FullPath
             Call Pic_gm_Paint(0)
             Pic_Gfg(0).Refresh()
         End If
@@ -336,7 +336,7 @@ Partial Public Class FrmM_EGFDat
         Dim FullPath As String = ""
 
         If FILE_IO_Gf.File_Open_Gf(0, 0, MGF.Gfs(1), "", FullPath) = 0 Then
-            I_Data_File_Path(3) = FullPath
+            m_EGF.I_Data_File_Path(3) = FullPath
             Call Set_Gf1_Peek_Control()
         End If
     End Sub
@@ -555,7 +555,7 @@ Partial Public Class FrmM_EGFDat
         Dim FullPath As String = ""
 
         If FILE_IO_Gf.File_Open_Gf(0, 0, MGF.Gfs(2), "", FullPath) = 0 Then
-            I_Data_File_Path(2) = FullPath
+            m_EGF.I_Data_File_Path(2) = FullPath
             Call Set_Gf_Peek_Control(2)
         End If
     End Sub
@@ -636,7 +636,7 @@ Partial Public Class FrmM_EGFDat
 
                     ' I_Data_File_Path slots are 0 for the surface curve, 1 for EFc(0), 2 for
                     ' Gfs(2) and 3 for Gfs(1).
-                    I_Data_File_Path(0) = Files(0)
+                    m_EGF.I_Data_File_Path(0) = Files(0)
 
                     MGF.Gfi.Copy(DGfd)
                     ' Gfs(0) must be filled before its peaks are searched. Gf1(0) is then reset to
@@ -652,7 +652,7 @@ Partial Public Class FrmM_EGFDat
                     ' otherwise the drop changes nothing.
                     If Opt_gm000.Checked Then
 
-                        I_Data_File_Path(1) = Files(0)
+                        m_EGF.I_Data_File_Path(1) = Files(0)
                         MGF.EFc(0).Copy(DGfd)
                     End If
 

@@ -96,6 +96,72 @@ Public Class FrmM_EQWDat
     End Sub
 
     ''' <summary>
+    ''' Called once by FrmMain before the tab is shown: builds the control arrays, the graphs (a
+    ''' drawing object and a bitmap behind each picture box), the colours, the working data and the
+    ''' drop targets.
+    ''' </summary>
+    Public Sub Set_Control()
+        Dim Lp, Jp As Integer
+
+        '-->GF,JW表示枠（0:サイト増幅特性 1:フーリエスペクトル、波形）
+        Pic_Gfg = New PictureBox() {Pic_gm00, Pic_gm01}
+        ReDim DGf(Pic_Gfg.Length - 1)
+        ReDim Pic_Gfb(Pic_Gfg.Length - 1)
+        Pic_JSg = Pic_gm02
+
+        '-->パラメータ設定用
+        Cmb_Rng = New ComboBox(,) {{Cmb_gm010, Cmb_gm011}, {Cmb_gm020, Cmb_gm021}}
+        Cmb_VRg = New ComboBox() {Cmb_gm030, Cmb_gm031}
+        Chk_GCD = New CheckBox() {Chk_gm100}
+        Opt_GCD = New RadioButton(,) {{Opt_gm0100, Opt_gm0101, Opt_gm0102, Opt_gm0103}}
+        Opt_Gfs = New RadioButton() {Opt_gm000, Opt_gm001, Opt_gm002}
+        Opt_Gft = New RadioButton() {Opt_gm010, Opt_gm011, Opt_gm012, Opt_gm013, Opt_gm014}
+        ' The file options of the reference and the target site, in the order of the drop panels.
+        Opt_Gsl = New RadioButton() {Opt_gm002, Opt_gm014}
+        Pnl_GPl = New Panel() {Pnl_gm010, Pnl_gm011}
+
+        Color_Gf_S = Color.Blue     'サイト増幅特性（参照地点）
+        Color_Gf_T = Color.Red      'サイト増幅特性（対象地点）
+
+        '-->計算用パラメータ
+        MWv.Init()
+        m_EWv.Init()
+        MWvEx.Init()
+        JWGfs.Init(0)
+        JWGft.Init(0)
+        DGfd.Init(0)
+        DJWd.Init(0)
+
+        For Lp = 0 To Pic_Gfg.Length - 1
+            DGf(Lp) = New Draw_Gf()
+            DGf(Lp).GLst.Init(0)
+            Dim bmp As New Bitmap(Pic_Gfg(Lp).Width, Pic_Gfg(Lp).Height)
+            Pic_Gfg(Lp).Image = bmp
+            Pic_Gfb(Lp) = Graphics.FromImage(bmp)
+        Next
+        DGf(0).Draw_Moshiki_GF(Pic_Gfg(0), Get_Cmb_Hni(0, Cmb_Rng(0, 0)), Get_Cmb_Hni(1, Cmb_Rng(0, 1)), 0.1, 100.0)
+        DGf(1).Draw_Moshiki_GF(Pic_Gfg(1), Get_Cmb_Hni(0, Cmb_Rng(1, 0)), Get_Cmb_Hni(1, Cmb_Rng(1, 1)), Get_Cmb_Vhn(0, Cmb_VRg(0)), Get_Cmb_Vhn(1, Cmb_VRg(1)))
+        DJS = New Draw_Js()
+        Dim jbmp As New Bitmap(Pic_JSg.Width, Pic_JSg.Height)
+        Pic_JSg.Image = jbmp
+        Pic_JSb = Graphics.FromImage(jbmp)
+
+        '-->ドロップ先（波形：グラフ2、サイト増幅特性：グラフ0の左右半分）
+        Pic_gm02.AllowDrop = True
+        Call Set_Pic_to_Pnl(0)
+
+        '-->範囲の選択肢（選択で枠が描き直される）
+        For Lp = 0 To Cmb_Rng.GetLength(0) - 1
+            For Jp = 0 To 1
+                Call Set_Cmb_Hni(Jp, Cmb_Rng(Lp, Jp))
+            Next
+        Next
+        For Jp = 0 To 1
+            Call Set_Cmb_Vhn(Jp, Cmb_VRg(Jp))
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Lays two transparent half-width drop panels side by side over one picture box. Index 0 sits
     ''' on the left half. With a 620-pixel box each panel is 310 wide and panel 1 starts at x = 310.
     ''' </summary>

@@ -92,6 +92,7 @@ Public Class FrmMain
 
         Chk_Protect_Attest(Me)
         Call GetRecentFile()
+        MenuItem_NewVer.Checked = g_VerCheckFlag
 
         frmMainName = "L1地震動補正 Ver" & SYSTEM_VER & " - "
 

@@ -15,7 +15,7 @@ Module Hlp_Lst
     Public HlpEXE As String
     Public sw_Gnk As Integer
     'HTML操作マニュアル呼出プロセス制御
-    Private Declare Function FindExecutable Lib "shell32.dll" Alias "FindExecutable" (lpFile As String, lpDirectory As String, lpResult As System.Text.StringBuilder) As Integer
+    Private Declare Function FindExecutable Lib "shell32.dll" Alias "FindExecutable" (<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> lpFile As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> lpDirectory As String, lpResult As System.Text.StringBuilder) As Integer
     Function FindExecutableFile(fileName As String) As String
         Dim result As String
         Dim p As New System.Text.StringBuilder(255)

@@ -15,10 +15,10 @@ Module Include
     'ShellからWeb起動
     Declare Function ShellExecute Lib "shell32.dll" Alias "ShellExecuteA" _
     (ByVal hWnd As Integer, _
-     ByVal lpOperation As String, _
-     ByVal lpFile As String, _
-     ByVal lpParameters As String, _
-     ByVal lpDirectory As String, _
+     <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpOperation As String, _
+     <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpFile As String, _
+     <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpParameters As String, _
+     <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpDirectory As String, _
      ByVal nShowCmd As Integer) As Integer
     Public g_VerCheckFlag As Boolean
     Public SW_Excel_Exst As Integer   'SW 0:Excelなし  1:Excel
