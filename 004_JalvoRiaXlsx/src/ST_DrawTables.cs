@@ -2,15 +2,15 @@ using System;
 
 namespace JalvoRia.Xlsx {
     /// <summary>
-    /// Theme colour names. Index 0 is the empty string, for an unset value; 1 to 12 follow the order of the theme's a:clrScheme (dk1, lt1, dk2, lt2, accent1-6, hlink, folHlink), so a theme number n is index n + 1. 13 to 16 are the text/background aliases of dk1, lt1, dk2, lt2. GetColorFromIndex gives the built-in (Office) theme colour as 0xRRGGBB, used until a theme part is imported.
+    /// Theme colour names. Index 0 is the empty string, for an unset value; 1 to 12 follow the spreadsheet's theme numbering (lt1, dk1, lt2, dk2, accent1-6, hlink, folHlink: theme 0 is lt1, theme 1 the dk1 of the default text), so a theme number n is index n + 1. 13 to 16 are the background/text aliases of lt1, dk1, lt2, dk2. GetColorFromIndex gives the built-in (Office) theme colour as 0xRRGGBB, used until a theme part is imported.
     /// </summary>
     internal sealed class ST_SchemeColorVal {
         private static string[] ST_SchemeColorVal_NameTable = {
             "",
-            "dk1",
             "lt1",
-            "dk2",
+            "dk1",
             "lt2",
+            "dk2",
             "accent1",
             "accent2",
             "accent3",
@@ -19,10 +19,10 @@ namespace JalvoRia.Xlsx {
             "accent6",
             "hlink",
             "folHlink",
-            "tx1",
             "bg1",
-            "tx2",
+            "tx1",
             "bg2",
+            "tx2",
             "phClr",
         };
         public static string GetName(int index) {
@@ -43,10 +43,10 @@ namespace JalvoRia.Xlsx {
         }
         private static int[] ST_SchemeColorVal_ColorTable = {
             0x000000,
-            0x000000, 0xFFFFFF, 0x1F497D, 0xEEECE1,
+            0xFFFFFF, 0x000000, 0xEEECE1, 0x1F497D,
             0x4F81BD, 0xC0504D, 0x9BBB59, 0x8064A2, 0x4BACC6, 0xF79646,
             0x0000FF, 0x800080,
-            0x000000, 0xFFFFFF, 0x1F497D, 0xEEECE1,
+            0xFFFFFF, 0x000000, 0xEEECE1, 0x1F497D,
             0x000000,
         };
         public static int GetCount() {
