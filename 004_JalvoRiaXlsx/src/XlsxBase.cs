@@ -477,8 +477,7 @@ namespace JalvoRia.Xlsx
                     retVal = SetDefaultElementData(xml, namespaceURI);
                 }
             }
-            catch (System.Exception dbgEx) { System.Console.Error.WriteLine("DBGL3 " + dbgEx); return false; }
-            if (false)
+            catch
             {
                 return false;
             }

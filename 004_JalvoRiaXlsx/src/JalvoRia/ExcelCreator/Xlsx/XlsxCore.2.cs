@@ -578,7 +578,8 @@ namespace JalvoRia.ExcelCreator.Xlsx
 		/// </summary>
 		public string Func
 		{
-			set { }
+			// A formula without its answer: Func2 writes it with no cached value.
+			set { Func2(value, null); }
 		}
 
 		/// <summary>

@@ -494,8 +494,9 @@ namespace JalvoRia.ExcelCreator.Xlsx
 			string sheetName = xlsxBookInfo.xlsxSheetData.GetSheetName();
 			string sheetName2 = XlsxShared.GetSheetNameString(sheetName);
 
-			XlsxShared.Cells c1 = new XlsxShared.Cells(sx,sy,0);
-			XlsxShared.Cells c2 = new XlsxShared.Cells(ex,ey,0);
+			// The area is absolute ($A$1:$F$21), as PrintTitle's rows are.
+			XlsxShared.Cells c1 = new XlsxShared.Cells(sx,sy,3);
+			XlsxShared.Cells c2 = new XlsxShared.Cells(ex,ey,3);
 
 			DefinedNameKey key = new DefinedNameKey();
 

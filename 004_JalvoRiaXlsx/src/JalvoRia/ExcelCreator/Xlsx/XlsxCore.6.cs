@@ -716,7 +716,7 @@ namespace JalvoRia.ExcelCreator.Xlsx
 			case CellStyles.Format:
         NumFmtKey numFmtKey = new NumFmtKey();
 				numFmtKey.formatCode = s;
-				xlsxBookInfo.xlsxSheetData.SetNumFmt(sx, sy, ex, sy, numFmtKey);
+				xlsxBookInfo.xlsxSheetData.SetNumFmt(sx, sy, ex, ey, numFmtKey);
 				break;
 			case CellStyles.Pattern:
 			  // The pattern number sits in bits 24 to 30 of val, so 0x03000000 gives 3. Values
