@@ -752,6 +752,13 @@ namespace JalvoRia.Xlsx
         {
             int ns = (ms && s >= b) ? s + move : s;
             int ne = (me && e >= b) ? e + move : e;
+            // a negative move deletes the cells it passes over: a coordinate from base that lands
+            // before it was deleted, so the range shrinks, or is gone when both ends were
+            bool sDeleted = move < 0 && ms && s >= b && ns < b;
+            bool eDeleted = move < 0 && me && e >= b && ne < b;
+            if (sDeleted && eDeleted) return false;
+            if (sDeleted) ns = b;
+            if (eDeleted) ne = b - 1;
             if (ns < 0 || ne < 0 || ns >= max || ne >= max)
             {
                 return false;

@@ -219,8 +219,8 @@ class Program
             g.Clear(Color.SteelBlue);
             bmp.Save(png, System.Drawing.Imaging.ImageFormat.Png);
         }
-        var dv = new DrawValue { lineColor = 0x0000FF, lineWeight = 2, lineStyle = 1, fillColor = 0xCCFFFF,
-                                 fontName = "IPAGothic", fontPoint = 11, fontColor = 0x000000, textAlign = 1, textAnchor = 1 };
+        var dv = new DrawValue { lineColor = 0x0000FF, lineWeight = 12700, lineStyle = 1, fillColor = 0xCCFFFF,
+                                 fontName = "IPAGothic", fontPoint = 1100, fontColor = 0x000000, textAlign = 1, textAnchor = 1 };
         using (var x = new XlsxCreator())
         {
             x.CreateBook(Path.Combine(dir, "drawing.xlsx"), 1, xlsxVersion.ver2010);
@@ -247,12 +247,12 @@ class Program
                 x.GetShapeData(i, ref data, ref place);
                 var info = new TextBoxInfo();
                 bool isText = x.GetTextBoxInfo(i, ref info);
-                Console.WriteLine("  #{0} type {1} drawType {2} text box {3}", i, type, data.drawType, isText);
+                Console.WriteLine("  #{0} type {1} drawType {2} shapeType {3} text box {4}", i, type, data.drawType, data.shapeType, isText);
                 if (isText)
                 {
                     var text = new TextBoxData();
                     x.GetTextBoxData(i, 0, 0, ref text);
-                    Console.WriteLine("     text [{0}]", text.text);
+                    Console.WriteLine("     text [{0}] {1}pt", text.text, text.fontPoint);
                 }
             }
             x.CloseBook(false);

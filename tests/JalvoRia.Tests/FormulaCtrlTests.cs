@@ -128,5 +128,24 @@ namespace JalvoRia.Tests
             Assert.Equal("Data!#REF!+Data!#REF!+A2", Formula(Part(output, "xl/worksheets/sheet2.xml"), "A1"));
             Assert.Equal("Data!$A$3:$B$4", Name(Part(output, "xl/workbook.xml"), "Total"));
         }
+
+        [Fact]
+        public void RowDeleteInsideRangesAndCellsGivesRefErrorsAndShrinksRanges()
+        {
+            // row 2 goes: a cell in it becomes #REF!, a range that starts in it shrinks
+            string output = Edit(x => x.RowDelete(1, 1));
+            Assert.Equal("A1+SUM(A2:A2)+#REF!+'Other Sheet'!A1", Formula(Part(output, "xl/worksheets/sheet1.xml"), "B2"));
+            Assert.Equal("Data!#REF!+Data!$A$2+A2", Formula(Part(output, "xl/worksheets/sheet2.xml"), "A1"));
+
+            // row 3 goes: a reference into it does not slide onto row 2, a range ending in it shrinks
+            output = Edit(x => x.RowDelete(2, 1));
+            Assert.Equal("Data!A2+Data!#REF!+A2", Formula(Part(output, "xl/worksheets/sheet2.xml"), "A1"));
+            Assert.Equal("Data!$B$3:$C$3", Name(Part(output, "xl/workbook.xml"), "Total"));
+
+            // rows 2 and 3 go: both references into them are #REF!, the name keeps its last row
+            output = Edit(x => x.RowDelete(1, 2));
+            Assert.Equal("Data!#REF!+Data!#REF!+A2", Formula(Part(output, "xl/worksheets/sheet2.xml"), "A1"));
+            Assert.Equal("Data!$B$2:$C$2", Name(Part(output, "xl/workbook.xml"), "Total"));
+        }
     }
 }

@@ -299,6 +299,50 @@ namespace JalvoRia.Tests
 
         /// <summary>A new cell takes its own style, else its row's, else its column's.</summary>
         [Fact]
+        public void Job5_DrawingsAreWrittenAndReadBack()
+        {
+            string file = PathOf("drawing.xlsx");
+            var dv = new DrawValue { lineColor = 0x0000FF, lineWeight = 12700, lineStyle = 1, fillColor = 0xCCFFFF,
+                                     fontName = "IPAGothic", fontPoint = 1100 };   // 11 pt
+            using (var x = new XlsxCreator())
+            {
+                x.CreateBook(file, 1, xlsxVersion.ver2010);
+                x.Pos(1, 1, 3, 4).AddShape(35, 0, 0, 0, 0, -1, -1, dv, 0);                 // ellipse
+                x.Pos(5, 1, 8, 4).AddTextBox(5, "テキスト", 0, 0, 0, 0, -1, -1, dv, 0);     // rect
+                x.CloseBook(true);
+                Assert.Equal(ErrorNo.NoError, x.ErrorNo);
+            }
+            XNamespace a = "http://schemas.openxmlformats.org/drawingml/2006/main";
+            Assert.Equal("1100", (string)Part(file, "xl/drawings/drawing1.xml").Descendants(a + "rPr").Single().Attribute("sz"));
+
+            using (var x = new XlsxCreator())
+            {
+                x.ReadBook(file);
+                x.SheetNo = 0;
+                int count = 0, pos = 0, type = -1;
+                x.GetShapeCount(ref count, ref pos);
+                Assert.Equal(2, count);
+                x.GetShapeType(ref type, ref pos);
+                Assert.Equal(0, type);      // every shape is reported drawable; GetShapeData tells its kind
+                Assert.Equal(1, pos);
+                var data = new ShapeData();
+                var place = new ShapePosition();
+                x.GetShapeData(0, ref data, ref place);
+                Assert.Equal(35, data.shapeType);
+                x.GetShapeData(1, ref data, ref place);
+                Assert.Equal(5, data.shapeType);
+                var info = new TextBoxInfo();
+                Assert.False(x.GetTextBoxInfo(0, ref info));
+                Assert.True(x.GetTextBoxInfo(1, ref info));
+                var text = new TextBoxData();
+                x.GetTextBoxData(1, 0, 0, ref text);
+                Assert.Equal("テキスト", text.text);
+                Assert.Equal(11.0, text.fontPoint);
+                x.CloseBook(false);
+            }
+        }
+
+        [Fact]
         public void NewCellStyleFallsBackFromRowToColumn()
         {
             string template = MakeBook("style_template.xlsx");

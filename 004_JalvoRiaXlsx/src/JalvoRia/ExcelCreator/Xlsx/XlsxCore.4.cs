@@ -33,6 +33,11 @@ namespace JalvoRia.ExcelCreator.Xlsx
                 SetError(ErrorNo.ERROR_SSXLS_READCELL_INVALID_FUNCTION);
                 return;
             }
+            // <f> holds the formula without its leading '='
+            if (function[0] == '=')
+            {
+                function = function.Substring(1);
+            }
 
             if (xlsxBookInfo.xlsxSheetData == null)
             {
