@@ -39,9 +39,10 @@ Module Hlp_Lst
         HlpPathM = "file:\\\" & STT_PATH & "\操作説明.pdf"
         HlpPathN = "file:\\\" & STT_PATH & "\商品概説.pdf"
 
-        ' Spaces become %20 so the file URL is still valid after a #page= fragment is appended.
-        HlpPathM = HlpPathM.Replace(" ", "%20")
-        HlpPathN = HlpPathN.Replace(" ", "%20")
+        ' Spaces become %20 and \ becomes / so the file URL is still valid after a #page= fragment
+        ' is appended and reaches the viewer unchanged as one argument.
+        HlpPathM = HlpPathM.Replace(" ", "%20").Replace("\", "/")
+        HlpPathN = HlpPathN.Replace(" ", "%20").Replace("\", "/")
 
 
         Dim i As Integer = 0
