@@ -359,12 +359,12 @@ Public Class FrmM_EQWDat
         End Select
         Set_Gf_Data(1)
 
-        If MWvEx.Ex_Gfs <> 0 Then
+        If MWvEx.Ex_Wvs <> 0 Then
             'サイト増幅特性（地震基盤〜工学的基盤）
             Call Set_Cal_Spc(JWGfs, MWv.Jws)
         End If
 
-        If MWvEx.Ex_Gft <> 0 Then
+        If MWvEx.Ex_Wvt <> 0 Then
             '応答のフーリエスペクトル配列
             Call Set_Cal_Spc(JWGft, MWv.Jwt)
         End If

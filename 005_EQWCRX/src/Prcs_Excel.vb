@@ -193,10 +193,9 @@ Module Prcs_Excel
         ' This Try is separate so a launch failure gets its own message after the file is already
         ' saved.
         Try
-            Dim p As New System.Diagnostics.Process
-            p.StartInfo.FileName = bmj
-
-            p.Start()
+            ' Platform adaptation: Mono's Process.Start refuses to open a document ("Access
+            ' denied"), so the book goes to the shell's handler, as the Help menu's PDFs do.
+            If ShellExecute(GetDesktopWindow, "open", bmj, Nothing, Nothing, 5) <= 31 Then Throw New System.ComponentModel.Win32Exception()
 
         Catch ex As Exception
             AS_MSG_BOX.AS_MSG("処理中に問題が発生しました", MsgBoxStyle.OkOnly, "エラー")
@@ -261,9 +260,9 @@ Module Prcs_Excel
         End Try
 
         Try
-            Dim p As New System.Diagnostics.Process
-            p.StartInfo.FileName = bmj
-            p.Start()
+            ' Platform adaptation: Mono's Process.Start refuses to open a document ("Access
+            ' denied"), so the book goes to the shell's handler, as the Help menu's PDFs do.
+            If ShellExecute(GetDesktopWindow, "open", bmj, Nothing, Nothing, 5) <= 31 Then Throw New System.ComponentModel.Win32Exception()
 
         Catch ex As Exception
             AS_MSG_BOX.AS_MSG("処理中に問題が発生しました", MsgBoxStyle.OkOnly, "エラー")
@@ -310,15 +309,18 @@ Module Prcs_Excel
             objExcel.DisplayAlerts = True
             '終了
 
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objTimeAxis)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objNewAxis)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objAxes)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objChart)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objChartObj)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objSheet)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objBook)
+            ' Platform adaptation: without COM (Mono) the Excel objects are plain .NET objects, and
+            ' ReleaseComObject throws for them ("Value must be a Com object"), so only COM objects
+            ' are released.
+            If System.Runtime.InteropServices.Marshal.IsComObject(objTimeAxis) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objTimeAxis)
+            If System.Runtime.InteropServices.Marshal.IsComObject(objNewAxis) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objNewAxis)
+            If System.Runtime.InteropServices.Marshal.IsComObject(objAxes) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objAxes)
+            If System.Runtime.InteropServices.Marshal.IsComObject(objChart) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objChart)
+            If System.Runtime.InteropServices.Marshal.IsComObject(objChartObj) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objChartObj)
+            If System.Runtime.InteropServices.Marshal.IsComObject(objSheet) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objSheet)
+            If System.Runtime.InteropServices.Marshal.IsComObject(objBook) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objBook)
 
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objExcel)
+            If System.Runtime.InteropServices.Marshal.IsComObject(objExcel) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objExcel)
         Catch ex As Exception
             ' The exception is passed to the caller, whose Catch shows the message and skips
             ' opening the file.
@@ -377,9 +379,9 @@ Module Prcs_Excel
         End Try
 
         Try
-            Dim p As New System.Diagnostics.Process
-            p.StartInfo.FileName = bmj
-            p.Start()
+            ' Platform adaptation: Mono's Process.Start refuses to open a document ("Access
+            ' denied"), so the book goes to the shell's handler, as the Help menu's PDFs do.
+            If ShellExecute(GetDesktopWindow, "open", bmj, Nothing, Nothing, 5) <= 31 Then Throw New System.ComponentModel.Win32Exception()
 
         Catch ex As Exception
             AS_MSG_BOX.AS_MSG("処理中に問題が発生しました", MsgBoxStyle.OkOnly, "エラー")
