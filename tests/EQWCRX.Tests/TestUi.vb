@@ -54,6 +54,8 @@ Public Module TestUi
 
     ''' <summary>The start: the settings, then the main form shown and loaded.</summary>
     Public Function StartMain() As FrmMain
+        ' A new process starts with unchanged data; module globals outlive the previous test.
+        FState.Dirty = False
         Call StartUp.Set_StartUp()
         Dim main As FrmMain = Global.EQW_CRX.My.MyProject.Forms.FrmMain
         main.Show()

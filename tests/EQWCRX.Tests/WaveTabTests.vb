@@ -244,7 +244,6 @@ Public Class WaveTabTests
                     Assert.Equal(t.Gf(i), c("C" & (i + 2)), 12)
                 Next
                 Assert.False(c.ContainsKey("B8194"))
-                FState.Dirty = False ' the round trips marked the data changed; the next start asks nothing
             End Sub)
     End Sub
 
