@@ -11,7 +11,7 @@ Imports GF = EQW_CRX.Include_Gf.GF_Data
 <Collection("Program")>
 Public Class SiteTabTests
     Const D As Double = 0.006103515625
-    Shared ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "SiteTabTests")
+    Shared ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "SiteTabTests_" & Guid.NewGuid().ToString("N"))
     Shared ReadOnly Site As Func(Of Double, Double) = Function(f) 1 + 4 * Bump(f, 2, 0.3) + 2 * Bump(f, 7, 1)
     Shared ReadOnly HvT As Func(Of Double, Double) = Function(f) 0.8 + 0.01 * f + 5 * Bump(f, 1.5, 0.25) + 1.5 * Bump(f, 6, 0.8)
     Shared ReadOnly HvR As Func(Of Double, Double) = Function(f) 0.8 + 0.01 * f + 3 * Bump(f, 3, 0.4) + Bump(f, 9, 1)
