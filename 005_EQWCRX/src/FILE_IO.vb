@@ -329,8 +329,9 @@ Module FILE_IO
         End If
     End Function
     ''' <summary>
-    ''' Splits at the last backslash, and the path keeps its trailing backslash. "C:\A\b.eqw" gives
-    ''' "C:\A\" and "b.eqw". With no backslash the path is "" and the name is the whole string.
+    ''' Splits at the last backslash or slash (Mono's file dialogs give "/" paths), and the path
+    ''' keeps its trailing separator. "C:\A\b.eqw" gives "C:\A\" and "b.eqw". With no separator the
+    ''' path is "" and the name is the whole string.
     ''' </summary>
     Public Sub GetFilePath(ByVal Moji As String, ByRef FPath As String, ByRef FName As String)
         Dim iLC As Integer
@@ -342,7 +343,7 @@ Module FILE_IO
         iLC = Len(Moji)
 
         Do While iLC >= 1
-            If Mid(Moji, iLC, 1) = "\" Then Exit Do
+            If Mid(Moji, iLC, 1) = "\" Or Mid(Moji, iLC, 1) = "/" Then Exit Do
             iLC = iLC - 1
         Loop
 
@@ -397,22 +398,23 @@ Module FILE_IO
 
         FileName = GetSetting(AppName:="EQW_CRX", Section:="Recent Files", Key:="RecentFile1")
 
+        ' Menu item 0 is never touched here. Items 1 to 4 are cleared first so that entries no
+        ' longer stored do not stay visible, also when none is left.
+        For LCnt = 0 To 3
+            RecentFile(LCnt + 1).Text = ""
+            RecentFile(LCnt + 1).Visible = False
+        Next
+
         If FileName <> "" Then
 
             ' GetAllSettings returns rows of key and value, so column 1 of each row is the stored
-            ' path.
+            ' path. The rows come in no fixed order (Mono's registry), so each goes to the item its
+            ' key names: "RecentFile3" to item 3.
             RetVal = GetAllSettings(AppName:="EQW_CRX", Section:="Recent Files")
 
-            ' Menu item 0 is never touched here. Items 1 to 4 are cleared first so that entries no
-            ' longer stored do not stay visible.
-            For LCnt = 0 To 3
-                RecentFile(LCnt + 1).Text = ""
-                RecentFile(LCnt + 1).Visible = False
-            Next
-
             For LCnt = 0 To UBound(RetVal) ' リスト表示
-                RecentFile(LCnt + 1).Text = RetVal(LCnt, 1)
-                RecentFile(LCnt + 1).Visible = True
+                RecentFile(Val(Mid(RetVal(LCnt, 0), 11))).Text = RetVal(LCnt, 1)
+                RecentFile(Val(Mid(RetVal(LCnt, 0), 11))).Visible = True
             Next
         End If
 
