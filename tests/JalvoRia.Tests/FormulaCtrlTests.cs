@@ -6,6 +6,7 @@ using System.Text;
 using System.Xml.Linq;
 using JalvoRia.ExcelCreator.Xlsx;
 using Xunit;
+using static JalvoRia.Tests.Ooxml;
 
 namespace JalvoRia.Tests
 {
@@ -15,10 +16,6 @@ namespace JalvoRia.Tests
     /// </summary>
     public class FormulaCtrlTests
     {
-        static readonly XNamespace M = "http://schemas.openxmlformats.org/spreadsheetml/2006/main";
-        const string R = "http://schemas.openxmlformats.org/officeDocument/2006/relationships";
-        const string PR = "http://schemas.openxmlformats.org/package/2006/relationships";
-        const string OD = "application/vnd.openxmlformats-officedocument.";
 
         /// <summary>Two sheets with formulas (listed in the calc chain) and two defined names.</summary>
         static void MakeTemplate(string path)
@@ -54,13 +51,6 @@ namespace JalvoRia.Tests
                         w.Write(p.xml);
                 }
             }
-        }
-
-        static XDocument Part(string xlsx, string name)
-        {
-            using (var zip = ZipFile.OpenRead(xlsx))
-            using (var r = new StreamReader(zip.GetEntry(name).Open()))
-                return XDocument.Parse(r.ReadToEnd());
         }
 
         static string Formula(XDocument sheet, string cell)

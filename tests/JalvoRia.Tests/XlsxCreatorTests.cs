@@ -7,6 +7,7 @@ using System.Xml.Linq;
 using JalvoRia.ExcelCreator.Xlsx;
 using JalvoRia.Xlsx;
 using Xunit;
+using static JalvoRia.Tests.Ooxml;
 
 namespace JalvoRia.Tests
 {
@@ -16,10 +17,6 @@ namespace JalvoRia.Tests
     /// </summary>
     public class XlsxCreatorTests
     {
-        static readonly XNamespace M = "http://schemas.openxmlformats.org/spreadsheetml/2006/main";
-        const string R = "http://schemas.openxmlformats.org/officeDocument/2006/relationships";
-        const string PR = "http://schemas.openxmlformats.org/package/2006/relationships";
-        const string OD = "application/vnd.openxmlformats-officedocument.";
 
         static readonly string Chart =
             "<?xml version=\"1.0\" encoding=\"UTF-8\" standalone=\"yes\"?>" +
@@ -94,11 +91,6 @@ namespace JalvoRia.Tests
                 if (entry == null) return null;
                 using (var r = new StreamReader(entry.Open())) return r.ReadToEnd();
             }
-        }
-
-        static XElement Cell(XDocument sheet, string r)
-        {
-            return sheet.Descendants(M + "c").FirstOrDefault(c => (string)c.Attribute("r") == r);
         }
 
         [Fact]

@@ -8,6 +8,7 @@ using System.Xml.Linq;
 using JalvoRia.ExcelCreator;
 using JalvoRia.ExcelCreator.Xlsx;
 using Xunit;
+using static JalvoRia.Tests.Ooxml;
 using FontStyle = JalvoRia.ExcelCreator.FontStyle;
 
 namespace JalvoRia.Tests
@@ -18,39 +19,12 @@ namespace JalvoRia.Tests
     /// </summary>
     public class XlsxJobsTests : IDisposable
     {
-        static readonly XNamespace M = "http://schemas.openxmlformats.org/spreadsheetml/2006/main";
         readonly string dir = Path.Combine(Path.GetTempPath(), "xlsxjobs_" + Guid.NewGuid().ToString("N"));
 
         public XlsxJobsTests() { Directory.CreateDirectory(dir); }
         public void Dispose() { Directory.Delete(dir, true); }
 
         string PathOf(string name) { return Path.Combine(dir, name); }
-
-        static XDocument Part(string xlsx, string name)
-        {
-            using (var zip = ZipFile.OpenRead(xlsx))
-            using (var s = zip.GetEntry(name).Open())
-                return XDocument.Load(s);
-        }
-
-        /// <summary>Changes one part of a package (as a spreadsheet program would have saved it).</summary>
-        static void EditPart(string xlsx, string name, Action<XDocument> edit)
-        {
-            using (var zip = ZipFile.Open(xlsx, ZipArchiveMode.Update))
-            {
-                var entry = zip.GetEntry(name);
-                XDocument doc;
-                using (var s = entry.Open()) doc = XDocument.Load(s);
-                edit(doc);
-                entry.Delete();
-                using (var s = zip.CreateEntry(name).Open()) doc.Save(s);
-            }
-        }
-
-        static XElement Cell(XDocument sheet, string r)
-        {
-            return sheet.Descendants(M + "c").FirstOrDefault(c => (string)c.Attribute("r") == r);
-        }
 
         static string Shared(string xlsx, XElement cell)
         {

@@ -9,6 +9,7 @@ using JalvoRia.ExcelCreator;
 using JalvoRia.ExcelCreator.Xlsx;
 using OpenMcdf;
 using Xunit;
+using static JalvoRia.Tests.Ooxml;
 
 namespace JalvoRia.Tests
 {
@@ -18,7 +19,6 @@ namespace JalvoRia.Tests
     /// </summary>
     public class XlsxTemplateTests : IDisposable
     {
-        static readonly XNamespace M = "http://schemas.openxmlformats.org/spreadsheetml/2006/main";
         static readonly XNamespace A = "http://schemas.openxmlformats.org/drawingml/2006/main";
         readonly string dir = Path.Combine(Path.GetTempPath(), "xlsxtemplate_" + Guid.NewGuid().ToString("N"));
 
@@ -26,26 +26,6 @@ namespace JalvoRia.Tests
         public void Dispose() { Directory.Delete(dir, true); }
 
         string PathOf(string name) { return Path.Combine(dir, name); }
-
-        static void EditPart(string xlsx, string name, Action<XDocument> edit)
-        {
-            using (var zip = ZipFile.Open(xlsx, ZipArchiveMode.Update))
-            {
-                var entry = zip.GetEntry(name);
-                XDocument doc;
-                using (var s = entry.Open()) doc = XDocument.Load(s);
-                edit(doc);
-                entry.Delete();
-                using (var s = zip.CreateEntry(name).Open()) doc.Save(s);
-            }
-        }
-
-        static XDocument Part(string xlsx, string name)
-        {
-            using (var zip = ZipFile.OpenRead(xlsx))
-            using (var s = zip.GetEntry(name).Open())
-                return XDocument.Load(s);
-        }
 
         string Template(string name, string a1)
         {
