@@ -477,6 +477,8 @@ Public Class FrmMain
     Private Sub FrmMain_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
         ' The splash is disposed only once the main form is visible.
         frmSplash.Dispose()
+        ' 起動時に最新バージョンをチェック: the same check as ヘルプ → 最新バージョンの確認.
+        If g_VerCheckFlag Then Call MenuItem_Update_Click(sender, e)
     End Sub
 
 End Class

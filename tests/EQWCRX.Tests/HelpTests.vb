@@ -133,49 +133,6 @@ Public Class HelpTests
             End Sub)
     End Sub
 
-    ''' <summary>
-    ''' Exit code 3 ends the process (End), so the program runs as its own process here, driven
-    ''' through its window: the two start notices answered, then ヘルプ → 最新バージョンの確認.
-    ''' </summary>
-    <Fact>
-    Public Sub UpdateCheck_ExitCode3_EndsTheProgramWithoutAPrompt()
-        Dim psi As New ProcessStartInfo("mono", "EQWCRX.exe") With {
-            .WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory,
-            .UseShellExecute = False, .RedirectStandardOutput = True}
-        psi.EnvironmentVariables("AUTOVERUP_EXIT") = "3"
-        Using p As Process = Process.Start(psi)
-            Dim output = p.StandardOutput.ReadToEndAsync()
-            Try
-                Keys("評価版", "key Return")
-                Keys("Excel未検出", "key Return")
-                Keys("L1地震動補正 Ver", "key alt+h sleep 1 key u")
-                Assert.True(p.WaitForExit(60000), "the program did not end")
-            Finally
-                If Not p.HasExited Then p.Kill()
-            End Try
-            Assert.Equal(0, p.ExitCode)
-            Assert.Contains("exit code 3", output.Result)
-        End Using
-    End Sub
-
-    ''' <summary>Waits for the window whose title starts with title (xwininfo reads the UTF-8 titles
-    ''' that xdotool's search misreads) and hands it the xdotool commands.</summary>
-    Private Shared Sub Keys(ByVal title As String, ByVal commands As String)
-        Dim id As Text.RegularExpressions.Match = Nothing
-        For i As Integer = 1 To 120
-            Dim psi As New ProcessStartInfo("xwininfo", "-root -tree") With {.UseShellExecute = False, .RedirectStandardOutput = True}
-            Using x As Process = Process.Start(psi)
-                id = Text.RegularExpressions.Regex.Match(x.StandardOutput.ReadToEnd(), "(0x[0-9a-f]+) """ & title)
-                x.WaitForExit()
-            End Using
-            If id.Success Then Exit For
-            Threading.Thread.Sleep(500)
-        Next
-        Assert.True(id.Success, title & " did not appear")
-        Threading.Thread.Sleep(1000)
-        Process.Start("xdotool", "windowfocus " & id.Groups(1).Value & " " & commands).WaitForExit()
-    End Sub
-
     <Fact>
     Public Sub CheckAtStart_TogglesTheMark_KeptAcrossRestarts()
         Dim before As Boolean

@@ -70,4 +70,21 @@ Public Module TestUi
             Thread.Sleep(50)
         Next
     End Sub
+    ''' <summary>Waits for the window whose title starts with title (xwininfo reads the UTF-8 titles
+    ''' that xdotool's search misreads) and hands it the xdotool commands.</summary>
+    Public Sub Keys(ByVal title As String, ByVal commands As String)
+        Dim id As Text.RegularExpressions.Match = Nothing
+        For i As Integer = 1 To 120
+            Dim psi As New ProcessStartInfo("xwininfo", "-root -tree") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+            Using x As Process = Process.Start(psi)
+                id = Text.RegularExpressions.Regex.Match(x.StandardOutput.ReadToEnd(), "(0x[0-9a-f]+) """ & title)
+                x.WaitForExit()
+            End Using
+            If id.Success Then Exit For
+            Threading.Thread.Sleep(500)
+        Next
+        Assert.True(id.Success, title & " did not appear")
+        Threading.Thread.Sleep(1000)
+        Process.Start("xdotool", "windowfocus " & id.Groups(1).Value & " " & commands).WaitForExit()
+    End Sub
 End Module
