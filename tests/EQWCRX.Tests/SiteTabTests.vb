@@ -179,6 +179,7 @@ Public Class SiteTabTests
                 File.Delete(p)
                 Prcs_Excel.Set_GFL_To_Excel(i, g)
                 Dim c = Cells(p), names = If(i = 1, {"B", "C", "E"}, {"B", "C", "D"})
+                Assert.Equal({0.006103515625, 50}, {Num(c("A2")), Num(c("A8193"))})   ' the template's frequencies
                 For k As Integer = 0 To 2
                     Assert.True(c.ContainsKey(names(k) & "1"))   ' the header row stays
                     Assert.Equal(cols(i)(k).Gf(0), Num(c(names(k) & "2")), 10)
