@@ -1671,8 +1671,8 @@ namespace JalvoRia.ExcelCreator
                         {
                             case '"':
                                 var quoteLen = aList[i + 1] - aList[i] - 1;
-                                Array.Copy(ach, aList[i] + 1, ach3, j, quoteLen - 1);
-                                j += quoteLen - 2;
+                                Array.Copy(ach, aList[i] + 1, ach3, j, quoteLen - 2);
+                                j += quoteLen - 3;
                                 break;
 
                             case '#':

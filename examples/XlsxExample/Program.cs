@@ -228,7 +228,7 @@ class Program
             x.Pos(5, 1, 7, 4).AddLine(1, 0, 0, 0, 0, -1, -1, dv, 0);
             x.Pos(1, 6, 3, 9).AddShape(35, 0, 0, 0, 0, -1, -1, dv, 0);
             x.Pos(5, 6, 8, 9).AddTextBox(5, "テキストボックス", 0, 0, 0, 0, -1, -1, dv, 0);
-            Check(x, "AddImage/Line/Shape/TextBox");   // shape types: 1 line, 35 ellipse, 5 rect
+            Check(x, "AddImage/Line/Shape/TextBox");
             x.CloseBook(true);
         }
         using (var x = new XlsxCreator())

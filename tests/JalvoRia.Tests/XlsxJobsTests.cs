@@ -297,8 +297,9 @@ namespace JalvoRia.Tests
                 x.GetShapeCount(ref count, ref pos);
                 Assert.Equal(2, count);
                 x.GetShapeType(ref type, ref pos);
-                Assert.Equal(0, type);      // every shape is reported drawable; GetShapeData tells its kind
-                Assert.Equal(1, pos);
+                Assert.Equal((35, 1), (type, pos));
+                x.GetShapeType(ref type, ref pos);
+                Assert.Equal((5, 2), (type, pos));
                 var data = new ShapeData();
                 var place = new ShapePosition();
                 x.GetShapeData(0, ref data, ref place);
@@ -353,6 +354,7 @@ namespace JalvoRia.Tests
         [InlineData(12345.678, "0.00E+00", "1.23E+04", -1)]
         [InlineData(3.14159, "", "3.14159", -1)]
         [InlineData(42, "000", "042", -1)]
+        [InlineData(12.5, "0.0\" kg\"", "12.5 kg", -1)]
         // dates and times
         [InlineData(43586, "yyyy/m/d", "2019/5/1", -1)]
         [InlineData(43586.75, "yyyy-mm-dd hh:mm:ss", "2019-05-01 18:00:00", -1)]

@@ -357,10 +357,10 @@ namespace JalvoRia.ExcelCreator.Xlsx
         {
             if (IsValid() == false) { return; }
 
-            shapeType = 0;
-
-            // pos is advanced by one on each call so the caller can walk the shapes in turn; the
-            // type is always reported as 0.
+            // The type of the shape at pos, as GetShapeData reports it (0 when there is none). pos
+            // is advanced by one on each call so the caller can walk the shapes in turn.
+            XlsxDrawValue drv = xlsxBookInfo.xlsxSheetData?.GetDrawValue(pos);
+            shapeType = drv == null ? 0 : drv.ShapeType;
             pos = ++pos;
         }
 
