@@ -93,7 +93,7 @@ namespace JalvoRia.Tests
         [Fact]
         public void SplitsPagesByHeight()
         {
-            ViewData vd = Convert(MakeBook("tall.xlsx", 120, 3, 10), Path.Combine(dir, "tall.pdf"));
+            ViewData vd = Convert(MakeBook("tall.xlsx", 200, 3, 10), Path.Combine(dir, "tall.pdf"));
             int room = vd.paperHeight - vd.marginArea.Y - vd.marginArea.Height;
             Assert.True(vd.pageRect.Count >= 3);
             Assert.Equal(0, vd.pageRect[0].Y);
@@ -110,7 +110,7 @@ namespace JalvoRia.Tests
                     Assert.True(used + vd.cellHeight[r.Height + 1] > room);  // and that row would not have fitted
                 }
             }
-            Assert.Equal(120, vd.pageRect.Last().Height);
+            Assert.Equal(200, vd.pageRect.Last().Height);
         }
 
         [Fact]
@@ -164,7 +164,7 @@ namespace JalvoRia.Tests
         {
             string pdf = Path.Combine(dir, "stop.pdf");
             var seen = new List<CreatorProgressEventArgs>();
-            Convert(MakeBook("stop.xlsx", 120, 3, 10), pdf, (s, e) => { seen.Add(e); e.Stop = true; });
+            Convert(MakeBook("stop.xlsx", 200, 3, 10), pdf, (s, e) => { seen.Add(e); e.Stop = true; });
 
             Assert.Single(seen);                                   // no page after the one that stopped it
             Assert.Equal(ProgressType.PDFCreate, seen[0].ProgressType);
