@@ -70,6 +70,7 @@ Public Module TestUi
             Thread.Sleep(50)
         Next
     End Sub
+
     ''' <summary>Waits for the window whose title starts with title (xwininfo reads the UTF-8 titles
     ''' that xdotool's search misreads) and hands it the xdotool commands.</summary>
     Public Sub Keys(ByVal title As String, ByVal commands As String)
