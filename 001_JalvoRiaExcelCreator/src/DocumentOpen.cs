@@ -720,10 +720,11 @@ namespace JalvoRia.ExcelCreator {
 				attr = xlsxCore.GetColXfNo( col );
 
 				if ( attr != -1 ) {
+					Array.Clear( vd.heightOrg, 0, maxY );
 					for ( row = 0; row < dc; row++ ) {
 						ad = vd.cellData[ row ];
 						if ( ad.start.X <= col && ad.start.Width >= col ) {
-							for ( y = ad.start.Y; y <= Math.Min( maxY - 1, ad.start.Bottom ); y++ ) {
+							for ( y = ad.start.Y; y <= Math.Min( maxY - 1, ad.start.Height ); y++ ) {
 								vd.heightOrg[ y ] = 1;
 							}
 						}
