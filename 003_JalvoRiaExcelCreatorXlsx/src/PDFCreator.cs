@@ -237,7 +237,12 @@ namespace JalvoRia.ExcelCreator.Xlsx {
 			catch {
 				return ErrorNo.CtEaFile;
 			}
-			return this.SavePDF(s, false);
+			try {
+				return this.SavePDF(s, false);
+			}
+			finally {
+				s.Close();
+			}
 		}// SaveAs
 
 		/// <summary>
@@ -257,7 +262,12 @@ namespace JalvoRia.ExcelCreator.Xlsx {
 			catch {
 				return ErrorNo.CtEaFile;
 			}
-			return this.SavePDF(s, delete);
+			try {
+				return this.SavePDF(s, delete);
+			}
+			finally {
+				s.Close();
+			}
 		}// SaveAs
 
 		/// <summary>
@@ -576,9 +586,11 @@ namespace JalvoRia.ExcelCreator.Xlsx {
 				// Copies the whole stream in one read; any error is swallowed, leaving an empty or
 				// partial work file that later reads as zero sheets.
 				byte[] bytes = new byte[(int)sourceStream.Length];
-				sourceStream.Read(bytes, 0, (int)sourceStream.Length);
+				sourceStream.Position = 0;
+				int read = 0, n;
+				while (read < bytes.Length && (n = sourceStream.Read(bytes, read, bytes.Length - read)) > 0) { read += n; }
 				FileStream writeStream = new FileStream(this.workFileName, FileMode.Create);
-				writeStream.Write(bytes, 0, bytes.Length);
+				writeStream.Write(bytes, 0, read);
 				writeStream.Close();
 			}
 			catch { }

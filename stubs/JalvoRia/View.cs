@@ -56,8 +56,7 @@ namespace JalvoRia.ExcelCreator.Xlsx {
 		}
 
 		/// <summary>
-		/// Writes the pages of the first sheetCount sheets to s. A FileStream (as PDFCreator.SaveAs
-		/// opens for a file name) is closed afterwards; other streams are flushed and left open.
+		/// Writes the pages of the first sheetCount sheets to s, which is flushed and left open.
 		/// </summary>
 		public void SavePDF( Stream s, int sheetCount ) {
 			document.IsProcessing = true;
@@ -106,7 +105,6 @@ namespace JalvoRia.ExcelCreator.Xlsx {
 				}
 			} finally {
 				s.Flush();
-				if ( s is FileStream ) { s.Close(); }
 				document.IsProcessing = false;
 			}
 		}
