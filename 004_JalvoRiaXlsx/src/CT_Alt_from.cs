@@ -99,10 +99,10 @@ namespace JalvoRia.Xlsx
             }
             // A value that does not parse leaves the matching rc field at 0, because TryParse
             // writes 0 when it fails.
-            Int32.TryParse(col.nodeValue, out rc.col);
-            Int32.TryParse(colOff.nodeValue, out rc.colOff);
-            Int32.TryParse(row.nodeValue, out rc.row);
-            Int32.TryParse(rowOff.nodeValue, out rc.rowOff);
+            Int32.TryParse(col == null ? null : col.nodeValue, out rc.col);
+            Int32.TryParse(colOff == null ? null : colOff.nodeValue, out rc.colOff);
+            Int32.TryParse(row == null ? null : row.nodeValue, out rc.row);
+            Int32.TryParse(rowOff == null ? null : rowOff.nodeValue, out rc.rowOff);
             return true;
         }
         /// <returns>success or failure</returns>
@@ -148,10 +148,10 @@ namespace JalvoRia.Xlsx
                 }//endif
             }//endwhile
             // Same conversion as the node reader. Text that is not an integer becomes 0.
-            Int32.TryParse(col.nodeValue, out rc.col);
-            Int32.TryParse(colOff.nodeValue, out rc.colOff);
-            Int32.TryParse(row.nodeValue, out rc.row);
-            Int32.TryParse(rowOff.nodeValue, out rc.rowOff);
+            Int32.TryParse(col == null ? null : col.nodeValue, out rc.col);
+            Int32.TryParse(colOff == null ? null : colOff.nodeValue, out rc.colOff);
+            Int32.TryParse(row == null ? null : row.nodeValue, out rc.row);
+            Int32.TryParse(rowOff == null ? null : rowOff.nodeValue, out rc.rowOff);
             return true;
         }
     }
