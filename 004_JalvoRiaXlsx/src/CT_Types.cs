@@ -26,10 +26,10 @@ namespace JalvoRia.Xlsx
 				}
 				XlsxAttribute attr = attrMap.currentItem;
 				switch ( attr.sName ) {
-					case "extension":
+					case "Extension":
 						this.GET_ELEMNTDATA_MACRO_ATTRIBUTES( ref extension, attr );
 						continue;
-					case "contentType":
+					case "ContentType":
 						this.GET_ELEMNTDATA_MACRO_ATTRIBUTES( ref contentType, attr );
 						continue;
 					default:
@@ -162,13 +162,15 @@ namespace JalvoRia.Xlsx
 		{
 			if ( replaceMode ) {
 				// Walks every child in the default node list. An item that is not a Default, or
-				// has no extension, will fail the cast or the compare below.
+				// has no extension, is skipped.
 				int len = childNodeList.Count;
 				for ( int i = 0 ; i < len ; ++i ) {
 					XlsxBase tok = childNodeList[i];
-					if ( tok.customClass != null )
+					if ( tok != null && tok.customClass != null )
 						tok = tok.customClass;
-					CT_Default d = ( CT_Default ) tok;
+					CT_Default d = tok as CT_Default;
+					if ( d == null || ! XlsxBaseAttr.IsValid( d.extension ) )
+						continue;
 					// Case-sensitive compare; replaces the content type of the first match only.
 					if ( string.Compare( d.extension.value, extension ) == 0 ) {
 						d.contentType.value = contentType;
@@ -183,7 +185,7 @@ namespace JalvoRia.Xlsx
 			r.SetParent( this, "Default" );
 			r.extension.value = extension;
 			r.contentType.value = contentType;
-			// Written as "Extension", while parsing only recognises the lowercase "extension".
+			// Written as "Extension", the same name that parsing recognises.
 			r.LearnAttribute( "Extension", null, r.extension, true );
 			r.LearnAttribute( "ContentType", null, r.contentType, true );
 			AppendDefaultNodeList( null, r, -1 );
