@@ -1,6 +1,7 @@
 using System;
 using System.Xml;
 using System.Collections.Generic;
+using System.Runtime.CompilerServices;
 
 namespace JalvoRia.Xlsx
 {
@@ -171,19 +172,19 @@ namespace JalvoRia.Xlsx
         }
         /// <summary>
         /// Returns 0 only when the diagonal flags match and all seven edges are the same
-        /// BorderDefine objects by reference; anything else returns -1, never 1.
+        /// BorderDefine objects by reference; anything else returns -1 or 1 by diagonal flags, then identity.
         /// </summary>
         internal override int ChildCompare(XlsxBase item1, XlsxBase item2)
         {
             CT_border bder = (CT_border)item1;
             CT_border key = (CT_border)item2;
 
-            if (bder.borderKey.diagonal != key.borderKey.diagonal) return -1;
+            if (bder.borderKey.diagonal != key.borderKey.diagonal) return bder.borderKey.diagonal < key.borderKey.diagonal ? -1 : 1;
             // 7 matches the number of edge slots filled in CT_border (left, top, right, bottom,
             // vertical, horizontal, diagonal).
             for (int loop=0; loop < 7; loop++)
             {
-                if (!object.ReferenceEquals(bder.borderKey.pos[loop], key.borderKey.pos[loop])) return -1;
+                if (!object.ReferenceEquals(bder.borderKey.pos[loop], key.borderKey.pos[loop])) return RuntimeHelpers.GetHashCode(bder.borderKey.pos[loop]) < RuntimeHelpers.GetHashCode(key.borderKey.pos[loop]) ? -1 : 1;
             }
             return 0;
         }
