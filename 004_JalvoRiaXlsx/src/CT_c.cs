@@ -1,5 +1,6 @@
 using System;
 using System.Text;
+using System.Globalization;
 using System.Xml;
 using System.IO;
 using JalvoRia.ExcelCreator;
@@ -560,14 +561,16 @@ namespace JalvoRia.Xlsx
             if (XlsxBaseAttr.IsValid(cell.t))
             {
                 t = new XlsxBaseAttr();
-                t = cell.t;
+                t.name = cell.t.name;
+                t.value = cell.t.value;
                 LearnAttribute("t", null, t, true);
             }
 
             if (XlsxBaseAttr.IsValid(cell.s))
             {
                 s = new XlsxBaseAttr();
-                s = cell.s;
+                s.name = cell.s.name;
+                s.value = cell.s.value;
                 LearnAttribute("s", null, s, true);
             }
         }
@@ -830,7 +833,7 @@ namespace JalvoRia.Xlsx
                     //
                     cellValue.s = f.nodeValue;
                     cellValue.valueType = XlsxCellValueType.Double;
-                    double.TryParse(v.nodeValue, out cellValue.dblVal);
+                    double.TryParse(v.nodeValue, NumberStyles.Float, CultureInfo.InvariantCulture, out cellValue.dblVal);
                     return true;
                 }
             }
@@ -848,7 +851,7 @@ namespace JalvoRia.Xlsx
                 // double
                 //
                 cellValue.valueType = XlsxCellValueType.Double;
-                double.TryParse(v.nodeValue, out cellValue.dblVal);
+                double.TryParse(v.nodeValue, NumberStyles.Float, CultureInfo.InvariantCulture, out cellValue.dblVal);
             }
             else
             {
@@ -1061,7 +1064,7 @@ namespace JalvoRia.Xlsx
                     
                 case XlsxCellValueType.Double:
                     v = CreateValue(true);
-                    v.nodeValue = cellValue.dblVal.ToString();
+                    v.nodeValue = cellValue.dblVal.ToString("R", CultureInfo.InvariantCulture);
                     break;
                 case XlsxCellValueType.String:
                     // A character is written when +.
@@ -1088,7 +1091,7 @@ namespace JalvoRia.Xlsx
                     if (cellValue.isNonValueTag == false)
                     {
                         v = CreateValue(true);
-                        v.nodeValue = cellValue.dblVal.ToString();
+                        v.nodeValue = cellValue.dblVal.ToString("R", CultureInfo.InvariantCulture);
                     }
 
                     break;
@@ -1492,7 +1495,7 @@ namespace JalvoRia.Xlsx
             }
             bytes = new Byte[size];
             memory.Read(bytes, 0, size);
-            return Encoding.Default.GetString(bytes);
+            return Encoding.UTF8.GetString(bytes);
         }
 
         /// <summary>
@@ -1526,7 +1529,7 @@ namespace JalvoRia.Xlsx
                 attr = new XlsxBaseAttr();
                 bytes = new Byte[size];
                 memory.Read(bytes, 0, size);
-                attr.name = Encoding.Default.GetString(bytes);
+                attr.name = Encoding.UTF8.GetString(bytes);
                 bytes = new Byte[4];
                 memory.Read(bytes, 0, 4);
                 size = BitConverter.ToInt32(bytes, 0);
@@ -1536,7 +1539,7 @@ namespace JalvoRia.Xlsx
                 }
                 bytes = new Byte[size];
                 memory.Read(bytes, 0, size);
-                attr.value = Encoding.Default.GetString(bytes);
+                attr.value = Encoding.UTF8.GetString(bytes);
             }
             return attr;
         }
@@ -1614,10 +1617,9 @@ namespace JalvoRia.Xlsx
                 return;
             }
 
-            // Encoding.Default is the system ANSI code page, so reading must run with the same
-            // code page for the stored text to round-trip; characters it cannot represent are
-            // replaced.
-            byte[] bytes = Encoding.Default.GetBytes(value);
+            // UTF-8 is used here and in ReadStringData, so the stored text round-trips whatever
+            // characters it holds.
+            byte[] bytes = Encoding.UTF8.GetBytes(value);
             memory.Write(BitConverter.GetBytes(bytes.Length), 0, 4);
             memory.Write(bytes, 0, bytes.Length);
         }
@@ -1649,13 +1651,13 @@ namespace JalvoRia.Xlsx
                 memory.Write(BitConverter.GetBytes(0), 0, 4);
                 return;
             }
-            byte[] bytes = Encoding.Default.GetBytes(attr.name);
+            byte[] bytes = Encoding.UTF8.GetBytes(attr.name);
             memory.Write(BitConverter.GetBytes(bytes.Length), 0, 4);
             if (bytes.Length != 0)
             {
                 memory.Write(bytes, 0, bytes.Length);
             }
-            bytes = Encoding.Default.GetBytes(attr.value);
+            bytes = Encoding.UTF8.GetBytes(attr.value);
             memory.Write(BitConverter.GetBytes(bytes.Length), 0, 4);
             if (bytes.Length != 0)
             {
