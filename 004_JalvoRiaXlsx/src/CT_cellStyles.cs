@@ -231,8 +231,8 @@ namespace JalvoRia.Xlsx
 			CT_cellStyle a = (CT_cellStyle)item1;
 			CT_cellStyle b = (CT_cellStyle)item2;
 			// An empty name on the left side always sorts after everything else, so such an entry
-			// is never found as a match. A null name throws here.
-			if (a.cellStyleKey.name.Length <= 0)
+			// is never found as a match. A null name is treated the same way.
+			if (string.IsNullOrEmpty(a.cellStyleKey.name))
 				return 1;
 			return string.Compare(a.cellStyleKey.name, b.cellStyleKey.name);
 		}
