@@ -221,6 +221,14 @@ namespace JalvoRia.Xlsx
 			return (child);
 		}
 
+		private static bool IsOn(string v)
+		{
+			int i;
+			if (Int32.TryParse(v, out i))
+				return i == 1;
+			return string.Compare(v, "true", StringComparison.OrdinalIgnoreCase) == 0;
+		}
+
 		///
 		///	タグ情報から検索用情報を取り出す(sort用）
 		///
@@ -244,34 +252,34 @@ namespace JalvoRia.Xlsx
 
 			if (XlsxBaseAttr.IsValid(applyAlignment))
 			{
-				// Int32.Parse throws on a non-numeric value. Any value other than 1 leaves the
+				// A value of 1 or true sets the flag. Any other value leaves the
 				// flag clear.
-				if (Int32.Parse(applyAlignment.value) == 1)
+				if (IsOn(applyAlignment.value))
 					xfKey.ApplyFlags |= XFKey.DEF_XF_applyAlignment;
 			}
 			if (XlsxBaseAttr.IsValid(applyBorder))
 			{
-				if (Int32.Parse(applyBorder.value) == 1)
+				if (IsOn(applyBorder.value))
 					xfKey.ApplyFlags |= XFKey.DEF_XF_applyBorder;
 			}
 			if (XlsxBaseAttr.IsValid(applyFill))
 			{
-				if (Int32.Parse(applyFill.value) == 1)
+				if (IsOn(applyFill.value))
 					xfKey.ApplyFlags |= XFKey.DEF_XF_applyFill;
 			}
 			if (XlsxBaseAttr.IsValid(applyFont))
 			{
-				if (Int32.Parse(applyFont.value) == 1)
+				if (IsOn(applyFont.value))
 					xfKey.ApplyFlags |= XFKey.DEF_XF_applyFont;
 			}
 			if (XlsxBaseAttr.IsValid(applyNumberFormat))
 			{
-				if (Int32.Parse(applyNumberFormat.value) == 1)
+				if (IsOn(applyNumberFormat.value))
 					xfKey.ApplyFlags |= XFKey.DEF_XF_applyNumberFormat;
 			}
 			if (XlsxBaseAttr.IsValid(applyProtection))
 			{
-				if (Int32.Parse(applyProtection.value) == 1)
+				if (IsOn(applyProtection.value))
 					xfKey.ApplyFlags |= XFKey.DEF_XF_applyProtection;
 			}
 
@@ -665,11 +673,12 @@ namespace JalvoRia.Xlsx
 			if ((ret = pA.quotePrefix - pB.quotePrefix) != 0)
 				return ret;
 
-			// When alignment applies, the result of the alignment comparison is final, and
-			// protection is never compared.
+			// When alignment applies, a difference in alignment decides; otherwise
+			// protection is compared next.
 			if ((pA.ApplyFlags & XFKey.DEF_XF_applyAlignment) != 0)
 			{
-				return AlignmentKey.Compare(pA.alignmentKey, pB.alignmentKey);
+				if ((ret = AlignmentKey.Compare(pA.alignmentKey, pB.alignmentKey)) != 0)
+					return ret;
 			}
 
 			if ((pA.ApplyFlags & XFKey.DEF_XF_applyProtection) != (pB.ApplyFlags & XFKey.DEF_XF_applyProtection))
