@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.Xml;
 
 namespace JalvoRia.Xlsx
@@ -369,9 +370,9 @@ namespace JalvoRia.Xlsx
 		#region TagToKey
 		internal void TagToKey()
 		{
-			// indexed, theme and auto go through uint.Parse, so each must be a plain unsigned
-			// decimal, or it throws. rgb is read as hex, for example "FF00FF00". tint uses
-			// TryParse and becomes 0.0 if it does not parse.
+			// indexed and theme go through uint.Parse, so each must be a plain unsigned
+			// decimal, or it throws. auto also accepts "true" or "false". rgb is read as hex,
+			// for example "FF00FF00". tint uses TryParse and becomes 0.0 if it does not parse.
 			if ( XlsxBaseAttr.IsValid( indexed ) == true ) {
 				colorDefine.Set_indexed( uint.Parse(indexed.value) );
 			}
@@ -379,7 +380,7 @@ namespace JalvoRia.Xlsx
 				colorDefine.Set_theme( uint.Parse(theme.value) );
 			}
 			if ( XlsxBaseAttr.IsValid( _auto ) == true ) {
-				colorDefine.Set_auto( uint.Parse(_auto.value) );
+				colorDefine.Set_auto( _auto.value == "true" ? 1u : ( _auto.value == "false" ? 0u : uint.Parse(_auto.value) ) );
 			}
 			if ( XlsxBaseAttr.IsValid( rgb ) == true ) {
 				uint rgbValue = XlsxShared.hexToUint( rgb.value );
@@ -387,7 +388,7 @@ namespace JalvoRia.Xlsx
 			}
 			if ( XlsxBaseAttr.IsValid( tint ) == true ) {
 				double tintValue;
-				double.TryParse( tint.value, out tintValue );
+				double.TryParse( tint.value, NumberStyles.Float, CultureInfo.InvariantCulture, out tintValue );
 				colorDefine.Set_tint( tintValue );
 			}
 		}
@@ -429,9 +430,9 @@ namespace JalvoRia.Xlsx
 			if ( (colorDefine.validFlgs & 16u) != 0 ) {
 				if ( tint == null ) { tint = new XlsxBaseAttr(); }
 				// tint is written with 17 fixed decimals so the value round-trips closely. For
-				// example -0.25 becomes "-0.25000000000000000". The output follows the current
-				// culture's decimal separator.
-				tint.value = String.Format( "{0:f17}", colorDefine.tint );
+				// example -0.25 becomes "-0.25000000000000000". The output always uses a period
+				// as the decimal separator.
+				tint.value = String.Format( CultureInfo.InvariantCulture, "{0:f17}", colorDefine.tint );
 				LearnAttribute( "tint", null, tint, false, -1 );
 			}
 		}
