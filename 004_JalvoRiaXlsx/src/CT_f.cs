@@ -75,6 +75,10 @@ namespace JalvoRia.Xlsx
                     }
                 }
             }
+            if (node.node.HasChildNodes)
+            {
+                this.nodeValue = node.node.InnerText;
+            }
             // Must run after all attributes are read because it depends on both si and ref.
             SetSharedRef();
             if (this.internalsi >= 0 &&
