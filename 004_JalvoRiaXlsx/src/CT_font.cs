@@ -1,3 +1,4 @@
+using System.Globalization;
 using System.Xml;
 
 namespace JalvoRia.Xlsx
@@ -99,7 +100,7 @@ namespace JalvoRia.Xlsx
             if (charset != null)
                 int.TryParse(charset.val.value, out fontKey.attr.charset);
             if (sz != null)
-                double.TryParse(sz.val.value, out fontKey.attr.sz);
+                double.TryParse(sz.val.value, NumberStyles.Float, CultureInfo.InvariantCulture, out fontKey.attr.sz);
             if (family != null)
                 int.TryParse(family.val.value, out fontKey.attr.family);
             // Presence alone sets the flag; a value such as val="0" still counts as 1.
@@ -186,9 +187,9 @@ namespace JalvoRia.Xlsx
             if (cmp != 0) return cmp;
             cmp = item1.fontKey.attr.strike - item2.fontKey.attr.strike;
             if (cmp != 0) return cmp;
-            // Size only reports a difference and always returns 1, so two fonts differing only in
-            // size are unequal but not ordered in both directions.
-            if (item1.fontKey.attr.sz - item2.fontKey.attr.sz != 0) return 1;
+            // Size is compared by value, so the smaller size sorts first.
+            cmp = item1.fontKey.attr.sz.CompareTo(item2.fontKey.attr.sz);
+            if (cmp != 0) return cmp;
             cmp = item1.fontKey.attr.u - item2.fontKey.attr.u;
             if (cmp != 0) return cmp;
             cmp = item1.fontKey.attr.vertAlign - item2.fontKey.attr.vertAlign;
