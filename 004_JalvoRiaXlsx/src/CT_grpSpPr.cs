@@ -130,17 +130,17 @@ internal class CT_grpSpPr : XlsxBase
                 XlsxNode childnode = list.currentItem;
                 if (childnode.nodeType == XmlNodeType.Element)
                 {
-                    // Fill children are matched with the xdr prefix. Children under other
+                    // Fill children are matched with the a prefix. Children under other
                     // prefixes, and xfrm and gradFill, go to the default list.
                     switch (childnode.sName)
                     {
-                    case "xdr:solidFill":
+                    case "a:solidFill":
                         this.GET_ELEMNTDATA_MACRO_CHILD_NODE(ref this.solidFill, childnode);
                         break;
-                    case "xdr:noFill":
+                    case "a:noFill":
                         this.GET_ELEMNTDATA_MACRO_CHILD_NODE(ref this.noFill, childnode);
                         break;
-                    case "xdr:blipFill":
+                    case "a:blipFill":
                         this.GET_ELEMNTDATA_MACRO_CHILD_NODE(ref this.blipFill, childnode);
                         break;
                     default:
@@ -203,13 +203,13 @@ internal class CT_grpSpPr : XlsxBase
                 {
                     switch (reader.Name)
                     {
-                    case "xdr:solidFill":
+                    case "a:solidFill":
                         this.GET_ELEMNTDATA_MACRO_CHILD_NODE(ref this.solidFill, reader);
                         break;
-                    case "xdr:noFill":
+                    case "a:noFill":
                         this.GET_ELEMNTDATA_MACRO_CHILD_NODE(ref this.noFill, reader);
                         break;
-                    case "xdr:blipFill":
+                    case "a:blipFill":
                         this.GET_ELEMNTDATA_MACRO_CHILD_NODE(ref this.blipFill, reader);
                         break;
                     default:
