@@ -374,9 +374,8 @@ namespace JalvoRia.Xlsx
 				{
 					ht = new XlsxBaseAttr();
 				}
-				// The source's attribute object is shared rather than copied, so later edits to ht
-				// affect both rows.
-				ht = row.ht;
+				// The source's name and value are copied into this row's own attribute object.
+				ht.name = row.ht.name;	ht.value = row.ht.value;
 				LearnAttribute("ht",null,ht);
 			}
 		}
