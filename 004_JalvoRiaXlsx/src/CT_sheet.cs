@@ -347,7 +347,6 @@ namespace JalvoRia.Xlsx
 						AppendDefaultNodeList( childNode );
 						break;
 					}
-					AppendDefaultNodeList( childNode );
 				}
 			}
 			return true;
