@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.Xml;
 using JalvoRia.ExcelCreator;
 
@@ -798,7 +799,7 @@ namespace JalvoRia.Xlsx
             }
             else if (XlsxBaseAttr.IsValid(row.ht))
             {
-                double.TryParse(row.ht.value, out rowHeight);
+                double.TryParse(row.ht.value, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out rowHeight);
                 return true;
             }
 
@@ -808,7 +809,7 @@ namespace JalvoRia.Xlsx
         }
         /// <summary>
         /// Rejects negative heights and rows outside 0..1048575, and creates the row when needed.
-        /// The height is written with the current culture's number format.
+        /// The height is written with the invariant number format.
         /// </summary>
         internal bool SetRowHeight(int sy, double rowHeight)
         {
@@ -840,7 +841,7 @@ namespace JalvoRia.Xlsx
             // updates the existing entries.
             bool createMode = !XlsxBaseAttr.IsValid(row.ht);
 
-            row.ht.value = rowHeight.ToString();
+            row.ht.value = rowHeight.ToString(CultureInfo.InvariantCulture);
             row.customHeight.value = "1";
 
             if (createMode)
