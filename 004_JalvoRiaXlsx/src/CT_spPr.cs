@@ -178,7 +178,7 @@ namespace JalvoRia.Xlsx
 
                 if (reader.NodeType == XmlNodeType.Element)
                 {
-                    switch (reader.Name)
+                    switch (reader.LocalName)
                     {
                         case "xfrm": this.GET_ELEMNTDATA_MACRO_CHILD_NODE<CT_xfrm>(ref this.xfrm, reader); break;
                         case "prstGeom": this.GET_ELEMNTDATA_MACRO_CHILD_NODE<CT_prstGeom>(ref this.prstGeom, reader); break;
