@@ -234,9 +234,9 @@ namespace JalvoRia.Xlsx
 
 			// A missing or non-numeric value parses as 0.
 			int _count = 0;
-			Int32.TryParse( count.value, out _count );
+			Int32.TryParse( XlsxBaseAttr.IsValid( count ) ? count.value : null, out _count );
 			int _uniqueCount = 0;
-			Int32.TryParse( uniqueCount.value, out _uniqueCount );
+			Int32.TryParse( XlsxBaseAttr.IsValid( uniqueCount ) ? uniqueCount.value : null, out _uniqueCount );
 			uniqueCount_difference = _count - _uniqueCount;
 			if ( uniqueCount_difference < 0 ) { uniqueCount_difference = 0; }
 
@@ -313,11 +313,23 @@ namespace JalvoRia.Xlsx
 			}
 
 			int _count = 0;
-			Int32.TryParse( this.count.value, out _count );
+			Int32.TryParse( XlsxBaseAttr.IsValid( this.count ) ? this.count.value : null, out _count );
 			int _uniqueCount = 0;
-			Int32.TryParse( uniqueCount.value, out _uniqueCount );
+			Int32.TryParse( XlsxBaseAttr.IsValid( uniqueCount ) ? uniqueCount.value : null, out _uniqueCount );
 			uniqueCount_difference = _count - _uniqueCount;
 			if ( uniqueCount_difference < 0 ) { uniqueCount_difference = 0; }
+
+			//
+			// Creating Index for Binary Search
+			//
+			if ( mainNodeList.Count > 0 )
+			{
+				for ( i = 0; i < mainNodeList.Count; i++ )
+				{
+					sortedIndex.Add( i );
+				}
+				sortedIndex.Sort( new CT_si_Comparer( mainNodeList, "" ) );
+			}
 
 			reader.Close();
 
@@ -341,7 +353,15 @@ namespace JalvoRia.Xlsx
 			// Strings may live either as child entries or only in the dictionary, depending on the
 			// mode, so the larger count is written.
 			int number = Math.Max( GetMainChildCount(), sst.sortedDictionary.Count );
+			if ( XlsxBaseAttr.IsValid( uniqueCount ) == false )
+			{
+				uniqueCount = new XlsxBaseAttr();
+			}
 			uniqueCount.value = number.ToString();
+			if ( XlsxBaseAttr.IsValid( count ) == false )
+			{
+				count = new XlsxBaseAttr();
+			}
 			count.value = ( number + uniqueCount_difference ).ToString();
 
 			XlsxNodeList oldNode = new XlsxNodeList( domParam.root );
@@ -437,7 +457,7 @@ namespace JalvoRia.Xlsx
 							}
 						}
 
-						if ( !sst.sortedDictionary.ContainsKey( key ) )
+						if ( key != null && !sst.sortedDictionary.ContainsKey( key ) )
 						{
 							sst.sortedDictionary.Add( key, i );
 						}
@@ -566,13 +586,13 @@ namespace JalvoRia.Xlsx
 			if ( x < count )
 			{
 				si2 = (CT_si)si[x];
-				s1 = ( si2.t.nodeValue != null ) ? si2.t.nodeValue : string.Empty;
+				s1 = ( si2.t != null && si2.t.nodeValue != null ) ? si2.t.nodeValue : string.Empty;
 			}
 
 			if ( y < count )
 			{
 				si2 = (CT_si)si[y];
-				s2 = ( si2.t.nodeValue != null ) ? si2.t.nodeValue : string.Empty;
+				s2 = ( si2.t != null && si2.t.nodeValue != null ) ? si2.t.nodeValue : string.Empty;
 			}
 
 			int len1 = s1.Length;
