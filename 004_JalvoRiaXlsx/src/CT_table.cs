@@ -252,17 +252,15 @@ namespace JalvoRia.Xlsx
 					XlsxNode child = nodeList.currentItem;
 					switch ( child.sName ) {
 						case "autoFilter":
-							// The switch ends with break rather than continue, so the append after
-							// it also runs for these children.
+							// These cases end with continue, so the append after the switch
+							// does not run for these children.
 							this.GET_ELEMNTDATA_MACRO_CHILD_NODE<CT_autoFilter>( ref this.autoFilter, child );
-							break;
+							continue;
 						case "tableColumns":
 							this.GET_ELEMNTDATA_MACRO_CHILD_NODE<CT_tableColumns>( ref this.tableColumns, child );
-							break;
+							continue;
 						default:
-							// Unknown elements are appended here and again just after the switch,
-							// so they go into the default node list twice.
-							this.AppendDefaultNodeList( child, null, -1 );
+							// Unknown elements are appended once, just after the switch.
 							break;
 						}
 					this.AppendDefaultNodeList( child, null, -1 );
