@@ -38,6 +38,10 @@ namespace JalvoRia.Xlsx
                     LearnAttribute(nodeMap.currentItem.sName, nodeMap.currentItem.sValue, null, false, -1);
                 }
             }
+            if (node.node.HasChildNodes)
+            {
+                nodeValue = node.node.InnerText;
+            }
             return true;
         }
         internal override bool GetElementData(System.Xml.XmlReader reader)
