@@ -802,8 +802,8 @@ namespace JalvoRia.Xlsx
 
 
         /// <summary>
-        /// In this reader path, the attribute step calls LearnAttribute with the reader's current
-        /// Name and Value and then moves back to the element.
+        /// In this reader path, each attribute is learnt by its Name and Value, and the reader then
+        /// moves back to the element.
         /// </summary>
         internal override bool GetElementData (XmlReader reader)
         {
@@ -811,7 +811,11 @@ namespace JalvoRia.Xlsx
             if (reader.HasAttributes)
             {
                 int iMax = reader.AttributeCount;
-                LearnAttribute (reader.Name, reader.Value);
+                for(int i = 0; i < iMax; ++i)
+                {
+                    reader.MoveToAttribute (i);
+                    LearnAttribute (reader.Name, reader.Value);
+                }
                 reader.MoveToElement ();
             }
             if (reader.IsEmptyElement)
