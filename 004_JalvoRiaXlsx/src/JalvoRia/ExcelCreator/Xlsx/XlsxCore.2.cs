@@ -1336,7 +1336,13 @@ namespace JalvoRia.ExcelCreator.Xlsx
 			// int.MaxValue bytes. Its original Position is restored afterwards.
 			long num = templateStream.Position;
 			byte[] bytes = new byte[(int)templateStream.Length];
-			templateStream.Read(bytes, 0, (int)templateStream.Length);
+			templateStream.Seek(0, SeekOrigin.Begin);
+			int readTotal = 0;
+			int readCount;
+			while ((readTotal < bytes.Length) && ((readCount = templateStream.Read(bytes, readTotal, bytes.Length - readTotal)) > 0))
+			{
+				readTotal += readCount;
+			}
 			templateStream.Seek(num, SeekOrigin.Begin);
 
 			try
