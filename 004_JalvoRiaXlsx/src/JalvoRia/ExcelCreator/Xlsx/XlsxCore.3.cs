@@ -673,6 +673,12 @@ namespace JalvoRia.ExcelCreator.Xlsx
 				return;
 			}
 
+			if (xlsxBookInfo.xlsxSheetData == null)	// 데이터가 없음
+			{
+				SetError(ErrorNo.InvalidSheetNo);
+				return;
+			}
+
 			string cell1 = null;
 			string cell2 = null;
 			Rectangle r = CellToPosition(this.xlsxBookInfo.xlsxBookData,cellString,ref cell1,ref cell2);
