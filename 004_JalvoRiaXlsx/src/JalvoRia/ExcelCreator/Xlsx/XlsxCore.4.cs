@@ -871,10 +871,10 @@ namespace JalvoRia.ExcelCreator.Xlsx
                 bData = new byte[64];
 
                 Array.Copy(printerData.data, 102, bData, 0, 64);
-                // The paper name is a 64-byte field at byte 102, decoded with the system default
-                // code page; trailing blanks are trimmed but NUL characters are not.
-                paperName = System.Text.Encoding.Default.GetString(bData);
-                paperName = paperName.TrimEnd();
+                // The paper name is a 64-byte field at byte 102, decoded as UTF-16; the text ends
+                // at the first NUL character and trailing blanks are trimmed.
+                paperName = System.Text.Encoding.Unicode.GetString(bData);
+                paperName = paperName.Split('\0')[0].TrimEnd();
             }
         }
 
@@ -1258,7 +1258,7 @@ namespace JalvoRia.ExcelCreator.Xlsx
                 xlsxBookInfo.xlsxSheetData.GetColWidth(-1, ref width);
                 if (width < 0)
                 {
-                    width = GetDefaultColWidth() / 256;
+                    width = GetDefaultColWidth() / 256.0;
                 }
             }
 
