@@ -546,7 +546,7 @@ namespace JalvoRia.ExcelCreator.Xlsx
                 ? false
                 : true;
             shapeData.isHalfCls = (drv.solidFill.srgbClr_alpha_val == 0)
-                ? false
+                ? shapeData.isHalfCls
                 : true;
 
 
