@@ -321,7 +321,7 @@ namespace JalvoRia.ExcelCreator.Xlsx
           }
           // A ',' or "_[" ends this address; what follows is the next address or the offset
           // suffix.
-          if (formatCell[i] == ',' || formatCell[i] == '_' && formatCell[i + 1] == '[')
+          if (formatCell[i] == ',' || formatCell[i] == '_' && i + 1 < formatCell.Length && formatCell[i + 1] == '[')
           {
             break;
           }
