@@ -1127,12 +1127,12 @@ namespace JalvoRia.ExcelCreator.Xlsx
 			Array.Copy(BitConverter.GetBytes(width), 0, printerSettingsBin.data, 0x0000052, 2);
 			if (!String.IsNullOrEmpty(paperName))
 			{
-				// paperName is padded with NUL characters to 64 chars so that exactly 0x40 bytes
-				// go to offset 0x66. A name longer than 64 characters makes CopyTo throw.
+				// paperName is padded with NUL characters to 64 chars and the first 0x40 bytes of
+				// its UTF-16 form go to offset 0x66. A name longer than 64 characters makes CopyTo throw.
 				Char[] cFormName = new Char[0x40];
 				paperName.CopyTo(0, cFormName, 0, paperName.Length);
 				String strFormName = new String(cFormName);
-				Array.Copy(Encoding.Default.GetBytes(strFormName), 0, printerSettingsBin.data, 0x066, 0x40);
+				Array.Copy(Encoding.Unicode.GetBytes(strFormName), 0, printerSettingsBin.data, 0x066, 0x40);
 
 			}
 
