@@ -39,8 +39,16 @@ namespace JalvoRia.ExcelCreator.Xlsx {
 			// then restored so the caller's stream is left where it was. The length is cast to
 			// int, so it must fit in an int.
 			long position = templateStream.Position;
-			byte[] templateBuff = new byte[(int)templateStream.Length];
-			templateStream.Read(templateBuff, 0, (int)templateStream.Length);
+			byte[] templateBuff = new byte[(int)(templateStream.Length - position)];
+			int readTotal = 0;
+			while (readTotal < templateBuff.Length) {
+				int readCount = templateStream.Read(templateBuff, readTotal, templateBuff.Length - readTotal);
+				if (readCount <= 0) {
+					Array.Resize(ref templateBuff, readTotal);
+					break;
+				}
+				readTotal += readCount;
+			}
 			templateStream.Seek(position, SeekOrigin.Begin);
 			
 
@@ -1093,7 +1101,7 @@ namespace JalvoRia.ExcelCreator.Xlsx {
 			// Any other index is used as the localSheetId, with -1 meaning workbook-wide.
 			if (index == -2) {
 				CT_workbook workbook = xlsxBookInfo.xlsxBookData.workbook;
-				int nodeNum = workbook.definedNames.mainNodeList.Count;
+				int nodeNum = (workbook.definedNames != null) ? workbook.definedNames.mainNodeList.Count : 0;
 				for (int i = 0; i < nodeNum; i++) {
 					CT_definedName definedName = (CT_definedName)workbook.definedNames.mainNodeList[i];
 					string name = definedName.name.value;
