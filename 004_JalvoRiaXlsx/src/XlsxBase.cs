@@ -124,6 +124,7 @@ namespace JalvoRia.Xlsx
                 reader.MoveToAttribute(i);
                 LearnAttribute(reader.Name, reader.Value);
             }
+            reader.MoveToElement();
             // An empty element has no end tag to consume, so reading stops here.
             if (reader.IsEmptyElement) return true;
             while (reader.Read())
@@ -578,17 +579,19 @@ namespace JalvoRia.Xlsx
                 }
             }
 
-            // A cell with no main children is written as a single v element from vValue when vMode
-            // is 1, and the cell's own end tag is written here as well, so the method returns
+            // A cell with no main children is written as its formula, if any, and a v element from
+            // vValue when vMode is 1, and the cell's own end tag is written here as well, so the method returns
             // early. This branch casts this to CT_c, so any node named "c" must be a CT_c.
             if ((mainNodeList.Count == 0) && string.Compare(nodeName, "c") == 0)
             {
                 var ct_c = (CT_c)this;
                 if (ct_c.f != null)
                 {
-                    // The formula child is written into a new, empty DOMPARAM, not into the
-                    // XmlWriter stream.
-                    ct_c.f.SetElementData(new DOMPARAM(), null);
+                    // With vMode 1 the formula child is written into the XmlWriter stream before
+                    // the v element. Otherwise it is only brought up to date in a new, empty
+                    // DOMPARAM and is written with the other children below.
+                    if (ct_c.vMode == 1) ct_c.f.SetElementData(xml, namespaceURI);
+                    else ct_c.f.SetElementData(new DOMPARAM(), null);
                 }
                 if (ct_c.vMode == 1)
                 {
