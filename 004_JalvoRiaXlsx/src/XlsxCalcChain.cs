@@ -34,9 +34,10 @@ namespace JalvoRia.Xlsx
             {
                 if (disposing)
                 {
-                    // Throws if the chain was never read, since the default constructor leaves it
+                    // The chain is null if it was never read, since the default constructor leaves it
                     // null.
-                    calcChain.Dispose();
+                    if (calcChain != null)
+                        calcChain.Dispose();
 
                     calcChain = null;
                 }
