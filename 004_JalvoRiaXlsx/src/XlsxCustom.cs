@@ -32,7 +32,8 @@ namespace JalvoRia.Xlsx
             {
                 if (disposing)
                 {
-                    Properties.Dispose();
+                    if (Properties != null)
+                        Properties.Dispose();
 
                     Properties = null;
                 }
