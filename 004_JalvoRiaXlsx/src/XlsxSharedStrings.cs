@@ -40,9 +40,10 @@ namespace JalvoRia.Xlsx
             {
                 if (disposing)
                 {
-                    // Throws if no table was ever read, because the default constructor leaves it
+                    // Skipped if no table was ever read, because the default constructor leaves it
                     // null.
-                    sst.Dispose();
+                    if (sst != null)
+                        sst.Dispose();
 
                     sst = null;
                 }
