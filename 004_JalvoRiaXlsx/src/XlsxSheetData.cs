@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Text;
 using System.IO;
 using JalvoRia;
@@ -75,7 +76,7 @@ namespace JalvoRia.Xlsx
 		internal bool GetElementData(XlsxNode node, XmlsEntry entry)
 		{
 			// A live reader means the part is read as a stream; otherwise the DOM node is wrapped.
-			worksheet = entry.xlsxXml.reader != null ? new CT_worksheet(null, entry) : new CT_worksheet(node, null, entry);
+			worksheet = entry != null && entry.xlsxXml.reader != null ? new CT_worksheet(null, entry) : new CT_worksheet(node, null, entry);
 			return true;
 		}
 		/// <summary>
@@ -312,7 +313,7 @@ namespace JalvoRia.Xlsx
                     }
                     if (XlsxBaseAttr.IsValid(col.width))
                     {
-                        double.TryParse(col.width.value, out colKey.width);
+                        double.TryParse(col.width.value, NumberStyles.Float, CultureInfo.InvariantCulture, out colKey.width);
                     }
                     clipData.colList.Add(colKey);
                 }
@@ -348,11 +349,14 @@ namespace JalvoRia.Xlsx
 			{
 				if (clipData.colList[i] != null)
 				{
-					// The positions are rewritten in place, so the clip's colList now holds the
-					// last paste position.
-					clipData.colList[i].min = sx + i;
-					clipData.colList[i].max = sx + i;
+					// The positions are set for this paste and then put back, so the clip can be
+					// pasted again.
+					int offset = clipData.colList[i].min - clipData.sx;
+					clipData.colList[i].min = sx + offset;
+					clipData.colList[i].max = sx + offset;
 					CreateColumn(clipData.colList[i]);
+					clipData.colList[i].min = clipData.sx + offset;
+					clipData.colList[i].max = clipData.sx + offset;
 				}
 			}
 			return ret;
@@ -1124,6 +1128,14 @@ namespace JalvoRia.Xlsx
 			{
 				return LtcLine(sx, sy, ex, ey, borderDefine);
 			}
+			if (ex == -1)
+			{
+				ex = sx;
+			}
+			if (ey == -1)
+			{
+				ey = sy;
+			}
 			bool retValue;
 			if ((retValue = OverLine(sx, sy, ex, sy, borderDefine)) == false)
 			{
@@ -1296,7 +1308,7 @@ namespace JalvoRia.Xlsx
 						varNameDef.sy = cell.ry;
 						varNameDef.xf = cell.internals;
 						varName.SearchVarNameNo(varNameDef, true);
-						cellValue.xfno = cell.s.value.Length > 0 ? cell.internals : -1;
+						cellValue.xfno = XlsxBaseAttr.IsValid(cell.s) ? cell.internals : -1;
 						cell.ClearCell(cellValue);
 					}
 				}
@@ -1401,7 +1413,7 @@ namespace JalvoRia.Xlsx
 				{
 					return false;
 				}
-				double.TryParse(worksheet.sheetFormatPr.defaultRowHeight.value, out rowHeight);
+				double.TryParse(worksheet.sheetFormatPr.defaultRowHeight.value, NumberStyles.Float, CultureInfo.InvariantCulture, out rowHeight);
 				return true;
 			}
 			return worksheet != null && worksheet.sheetData != null ? worksheet.sheetData.GetRowHeight(sy, ref rowHeight) : false;
@@ -1426,7 +1438,7 @@ namespace JalvoRia.Xlsx
 				}
 				// The attribute is registered only the first time it gets a value.
 				bool newCreated = (worksheet.sheetFormatPr.defaultRowHeight.value == null) ? true : false;
-				worksheet.sheetFormatPr.defaultRowHeight.value = rowHeight.ToString();
+				worksheet.sheetFormatPr.defaultRowHeight.value = rowHeight.ToString(CultureInfo.InvariantCulture);
 				if (newCreated == true)
 				{
 					worksheet.sheetFormatPr.LearnAttribute("defaultRowHeight", null, worksheet.sheetFormatPr.defaultRowHeight, false, -1);
@@ -1456,7 +1468,7 @@ namespace JalvoRia.Xlsx
 							colWidth = -1.0;
 							return false;
 						}
-						double.TryParse(worksheet.sheetFormatPr.defaultColWidth.value, out colWidth);
+						double.TryParse(worksheet.sheetFormatPr.defaultColWidth.value, NumberStyles.Float, CultureInfo.InvariantCulture, out colWidth);
 						return true;
 					}
 				}
@@ -1485,7 +1497,7 @@ namespace JalvoRia.Xlsx
 					return false;
 				}
 				bool newCreated = (worksheet.sheetFormatPr.defaultColWidth.value == null) ? true : false;
-				worksheet.sheetFormatPr.defaultColWidth.value = colWidth.ToString();
+				worksheet.sheetFormatPr.defaultColWidth.value = colWidth.ToString(CultureInfo.InvariantCulture);
 				if (newCreated == true)
 				{
 					worksheet.sheetFormatPr.LearnAttribute("defaultColWidth", null, worksheet.sheetFormatPr.defaultColWidth, false, -1);
@@ -1773,7 +1785,7 @@ namespace JalvoRia.Xlsx
 			}
 			// When the page setup already points at a settings part, the bytes are replaced in
 			// place. Otherwise a new part, relationship and r:id are created.
-			if (worksheet.pageSetup.r_id.value.Length > 0)
+			if (!string.IsNullOrEmpty(worksheet.pageSetup.r_id.value))
 			{
 				int index = -1;
 				CT_Relationship ctRelationship = sheetRelationships.SelectId(worksheet.pageSetup.r_id.value, ref index);
