@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Xml;
 
 namespace JalvoRia.Xlsx
@@ -298,15 +299,15 @@ namespace JalvoRia.Xlsx
 				if(XlsxBaseAttr.IsValid(gradientFill.type))
 					fillKey.attr.gradientFillType = ST_GradientType.GetIndex(gradientFill.type.value);
 				if(XlsxBaseAttr.IsValid(gradientFill.left))
-					double.TryParse(gradientFill.left.value, out fillKey.attr.left);
+					double.TryParse(gradientFill.left.value, NumberStyles.Float, CultureInfo.InvariantCulture, out fillKey.attr.left);
 				if(XlsxBaseAttr.IsValid(gradientFill.right))
-					double.TryParse(gradientFill.right.value, out fillKey.attr.right);
+					double.TryParse(gradientFill.right.value, NumberStyles.Float, CultureInfo.InvariantCulture, out fillKey.attr.right);
 				if(XlsxBaseAttr.IsValid(gradientFill.top))
-					double.TryParse(gradientFill.top.value, out fillKey.attr.top);
+					double.TryParse(gradientFill.top.value, NumberStyles.Float, CultureInfo.InvariantCulture, out fillKey.attr.top);
 				if(XlsxBaseAttr.IsValid(gradientFill.bottom))
-					double.TryParse(gradientFill.bottom.value, out fillKey.attr.bottom);
+					double.TryParse(gradientFill.bottom.value, NumberStyles.Float, CultureInfo.InvariantCulture, out fillKey.attr.bottom);
 				if(XlsxBaseAttr.IsValid(gradientFill.degree))
-					double.TryParse(gradientFill.degree.value, out fillKey.attr.degree);
+					double.TryParse(gradientFill.degree.value, NumberStyles.Float, CultureInfo.InvariantCulture, out fillKey.attr.degree);
 			}
 
 			return true;
@@ -385,9 +386,9 @@ namespace JalvoRia.Xlsx
 				ct.type.value = ST_GradientType.GetName(fillDefine.gradientFillType);
 				ct.LearnAttribute("type", null, ct.type);
 
-				// The {0:f9} format gives nine decimals in the current culture. For example, 0.5
+				// The {0:f9} format gives nine decimals in the invariant culture. For example, 0.5
 				// becomes "0.500000000".
-				string				val = string.Format("{0:f9}", fillDefine.left);
+				string				val = string.Format(CultureInfo.InvariantCulture, "{0:f9}", fillDefine.left);
 
 				if ( ct.left == null ) {
 					ct.left = new XlsxBaseAttr();
@@ -395,21 +396,21 @@ namespace JalvoRia.Xlsx
 				ct.left.value = val;
 				ct.LearnAttribute("left", null, ct.left);
 
-				val = string.Format("{0:f9}", fillDefine.right);
+				val = string.Format(CultureInfo.InvariantCulture, "{0:f9}", fillDefine.right);
 				if ( ct.right == null ) {
 					ct.right = new XlsxBaseAttr();
 				}
 				ct.right.value = val;
 				ct.LearnAttribute("right", null, ct.right);
 
-				val = string.Format("{0:f9}", fillDefine.top);
+				val = string.Format(CultureInfo.InvariantCulture, "{0:f9}", fillDefine.top);
 				if ( ct.top == null ) {
 					ct.top = new XlsxBaseAttr();
 				}
 				ct.top.value = val;
 				ct.LearnAttribute("top", null, ct.top);
 
-				val = string.Format("{0:f9}", fillDefine.bottom);
+				val = string.Format(CultureInfo.InvariantCulture, "{0:f9}", fillDefine.bottom);
 				if ( ct.bottom == null ) {
 					ct.bottom = new XlsxBaseAttr();
 				}
@@ -417,7 +418,7 @@ namespace JalvoRia.Xlsx
 				ct.LearnAttribute("bottom", null, ct.bottom);
 
 				if ( fillDefine.degree != 0 ) {
-					val = string.Format("{0:f9}", fillDefine.degree);
+					val = string.Format(CultureInfo.InvariantCulture, "{0:f9}", fillDefine.degree);
 					if ( ct.degree == null ) {
 						ct.degree = new XlsxBaseAttr();
 					}
@@ -839,8 +840,8 @@ namespace JalvoRia.Xlsx
 		}
 
 		/// <summary>
-		/// The flags become 1 whenever the attribute is present, whatever its text, so an attribute
-		/// written as "0" still sets the flag.
+		/// The flags become 1 whenever the attribute is present, unless its text is "0" or
+		/// "false", which gives 0.
 		/// </summary>
 		internal void TagToKey()
 		{
@@ -853,15 +854,15 @@ namespace JalvoRia.Xlsx
 			if(XlsxBaseAttr.IsValid(textRotation))
 				int.TryParse(textRotation.value, out alignmentKey.textRotation);
 			if(XlsxBaseAttr.IsValid(wrapText))
-				alignmentKey.wrapText = 1;
+				alignmentKey.wrapText = (wrapText.value == "0" || wrapText.value == "false") ? 0 : 1;
 			if(XlsxBaseAttr.IsValid(shrinkToFit))
-				alignmentKey.shrinkToFit = 1;
+				alignmentKey.shrinkToFit = (shrinkToFit.value == "0" || shrinkToFit.value == "false") ? 0 : 1;
 			if(XlsxBaseAttr.IsValid(mergeCell))
-				alignmentKey.mergeCell = 1;
+				alignmentKey.mergeCell = (mergeCell.value == "0" || mergeCell.value == "false") ? 0 : 1;
 			if(XlsxBaseAttr.IsValid(readingOrder))
 				int.TryParse(readingOrder.value, out alignmentKey.readingOrder);
 			if(XlsxBaseAttr.IsValid(justifyLastLine))
-				alignmentKey.justifyLastLine = 1;
+				alignmentKey.justifyLastLine = (justifyLastLine.value == "0" || justifyLastLine.value == "false") ? 0 : 1;
 			if(XlsxBaseAttr.IsValid(relativeIndent))
 				int.TryParse(relativeIndent.value, out alignmentKey.relativeIndent);
 		}
