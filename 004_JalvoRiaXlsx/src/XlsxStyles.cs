@@ -35,8 +35,9 @@ namespace JalvoRia.Xlsx
             {
                 if (disposing)
                 {
-                    // Throws if the stylesheet was never read, since nothing here creates it.
-                    styleSheet.Dispose();
+                    // The stylesheet is absent if it was never read, since nothing here creates it.
+                    if (styleSheet != null)
+                        styleSheet.Dispose();
 
                     styleSheet = null;
                 }
