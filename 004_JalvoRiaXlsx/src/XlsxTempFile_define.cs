@@ -134,9 +134,8 @@ namespace JalvoRia.Xlsx
 			s.u = u;
 			s.vertAlign = vertAlign;
 
-			// The target gets a reference to this font's ColorDefine instance, not a separate
-			// copy.
-			s.col = col;
+			// The target's ColorDefine instance is filled through ColorDefine.CopyTo.
+			col.CopyTo( ref s.col );
 		}
 	}
 
@@ -186,11 +185,11 @@ namespace JalvoRia.Xlsx
 				return ;
 			}
 
-			// Both colors are shared by reference with the target, not copied.
-			s.bgcol = bgcol;
+			// Both colors are copied into the target's own instances.
+			bgcol.CopyTo( ref s.bgcol );
 			s.bottom = bottom;
 			s.degree = degree;
-			s.fgcol = fgcol;
+			fgcol.CopyTo( ref s.fgcol );
 			s.gradientFillType = gradientFillType;
 			s.imageId = imageId;
 			s.left = left;
