@@ -179,9 +179,9 @@ namespace JalvoRia.Xlsx {
                     if (!ZipAppendFromFile(zip, (int)xmlsEntry[n].fileInfo.compression_method, 
                                                         xmlsEntry[n].fullName, 
                                                         xmlsEntry[n].xlsxXml.temporaryFile.GetFileName())) {
-                        // A part that fails to append is skipped, and the archive is still closed
-                        // and reported as successful.
-                        continue;
+                        // A part that fails to append closes the archive and reports failure.
+                        zip.zipClose(null);
+                        return false;
                     }
                 } else if (xmlsEntry[n].DOMParam.document != null) {
                     XmlDocument document = (XmlDocument)xmlsEntry[n].DOMParam.document;
@@ -195,11 +195,16 @@ namespace JalvoRia.Xlsx {
                         tempFile.Dispose();
                         continue;
                     }
-                } else
-                    ZipAppendFromMemory(zip, (int)xmlsEntry[n].fileInfo.compression_method,
+                    tempFile.Dispose();
+                    zip.zipClose(null);
+                    return false;
+                } else if (!ZipAppendFromMemory(zip, (int)xmlsEntry[n].fileInfo.compression_method,
                                                         xmlsEntry[n].fullName,
                                                         xmlsEntry[n].fileData,
-                                                        xmlsEntry[n].fileDataSize);
+                                                        xmlsEntry[n].fileDataSize)) {
+                    zip.zipClose(null);
+                    return false;
+                }
             }
             if (zip.zipClose(null) != 0) {
                 return false;
@@ -259,9 +264,8 @@ namespace JalvoRia.Xlsx {
                 entry.fileName.EndsWith(".xml")) {
                 int length = entry.fileName.Length;
                 if (String.Compare(entry.fileName, length - 4, ".xml", 0, 4) == 0) {
-                    // Encoding.Default is the system ANSI code page, so characters outside it in
-                    // docData may not survive the conversion.
-                    Stream stream = new MemoryStream(System.Text.Encoding.Default.GetBytes(docData));
+                    // UTF-8 keeps every character of docData through the conversion.
+                    Stream stream = new MemoryStream(System.Text.Encoding.UTF8.GetBytes(docData));
                     entry.xlsxXml.reader = XmlReader.Create(stream);
                     entry.xlsxXml.Attach();
                     entry.DOMParam.namespaceURI = entry.xlsxXml.reader.NamespaceURI;
