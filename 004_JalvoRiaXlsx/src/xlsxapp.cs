@@ -439,9 +439,14 @@ namespace JalvoRia.Xlsx
 			child.Target = new XlsxBaseAttr();
 			child.SetParent(this, "Relationship");
 
-			// The source Id is copied as is, and maxId is not updated. Any clash with Ids in this
-			// collection depends on how the caller uses it.
+			// The source Id is copied as is, and maxId is raised past a numeric "rId" suffix. Any
+			// clash with Ids in this collection depends on how the caller uses it.
 			child.Id.value = source.Id.value;
+			if (maxId != -1 && String.Compare("rId", 0, child.Id.value, 0, 3) == 0)
+			{
+				int no;
+				if (int.TryParse(child.Id.value.Substring(3), out no) && maxId < no) maxId = no;
+			}
 			child.Type.value = source.Type.value;
 			// A null sTarget keeps the source target, so the caller can pass a new target only
 			// when the linked part has moved.
@@ -802,6 +807,7 @@ namespace JalvoRia.Xlsx
 			// both lists in step.
 			if (num != searchTable.Count)
 			{
+				searchTable.Clear();
 				for (i = 0; i < num; i++)
 				{
 					CT_definedName child = (CT_definedName)mainNodeList[i];
