@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.Xml;
 using System.Collections.Generic;
 
@@ -120,7 +121,7 @@ namespace JalvoRia.Xlsx
             // Each property is written only when set, so 0 values for sz, family, charset and the
             // flags add no element; order of calls gives the element order in the XML.
             if (wkSearchKey.fontKey.attr.sz > 0)
-                wkSearchKey.sz=wkSearchKey.Create_has_val_only("sz", wkSearchKey.fontKey.attr.sz.ToString());
+                wkSearchKey.sz=wkSearchKey.Create_has_val_only("sz", wkSearchKey.fontKey.attr.sz.ToString(CultureInfo.InvariantCulture));
             if (wkSearchKey.fontKey.attr.col.validFlgs != 0)
                 wkSearchKey.color = wkSearchKey.CreateColor(wkSearchKey.fontKey.attr.col, null);
 
