@@ -133,6 +133,25 @@ namespace JalvoRia.Tests
                 Assert.Equal("日本語", x.Cell("A1").Str);
                 x.CloseBook(false);
             }
+
+            // a culture with a decimal comma still writes numbers with a decimal point
+            string comma = PathOf("comma.xlsx");
+            CultureInfo culture = CultureInfo.CurrentCulture;
+            CultureInfo.CurrentCulture = new CultureInfo("de-DE");
+            try
+            {
+                using (var x = new XlsxCreator())
+                {
+                    x.CreateBook(comma, 1, xlsxVersion.ver2010);
+                    x.Pos(0, 0).Double = 3.25;
+                    x.Pos(0, 0).RowHeight = 12.75;
+                    x.CloseBook(true);
+                }
+            }
+            finally { CultureInfo.CurrentCulture = culture; }
+            sheet = Part(comma, "xl/worksheets/sheet1.xml");
+            Assert.Equal("3.25", Cell(sheet, "A1").Element(M + "v").Value);
+            Assert.Equal("12.75", (string)sheet.Descendants(M + "row").First().Attribute("ht"));
         }
 
         [Fact]
@@ -315,6 +334,19 @@ namespace JalvoRia.Tests
                 Assert.Equal(11.0, text.fontPoint);
                 x.CloseBook(false);
             }
+
+            // a picture added to a book that already holds one leaves one png content type
+            string png = PathOf("dot.png"), picture = PathOf("picture.xlsx"), again = PathOf("again.xlsx");
+            using (var bmp = new Bitmap(4, 4)) bmp.Save(png, System.Drawing.Imaging.ImageFormat.Png);
+            for (int i = 0; i < 2; i++)
+                using (var x = new XlsxCreator())
+                {
+                    if (i == 0) x.CreateBook(picture, 1, xlsxVersion.ver2010); else x.OpenBook(again, picture);
+                    x.Pos(1, 1, 3, 4).AddImage(png, 0, 0, 0, 0, -1, -1, dv, 0);
+                    x.CloseBook(true);
+                    Assert.Equal(ErrorNo.NoError, x.ErrorNo);
+                }
+            Assert.Single(Part(again, "[Content_Types].xml").Root.Elements().Where(e => (string)e.Attribute("Extension") == "png"));
         }
 
         [Fact]
