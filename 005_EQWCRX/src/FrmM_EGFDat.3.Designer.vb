@@ -1,4 +1,0 @@
-Partial Class FrmM_EGFDat
-    Inherits System.Windows.Forms.Form
-
-End Class
