@@ -455,7 +455,7 @@ namespace JalvoRia.Xlsx
 
             this.baseXlsxZip = xlsxZip;
             // Each known image or binary default extension sets its own bit. A "bin" default whose
-            // content type is the VBA project type also sets 32768.
+            // content type is the VBA project type also sets ContentTypeDefault.
             validContentTypeFlags = 0;
             XlsxNode node = null;
             int count = 0;
@@ -489,28 +489,28 @@ namespace JalvoRia.Xlsx
                         switch (ct_default.@extension.value)
                         {
                             case "jpeg":
-                                validContentTypeFlags |= 1u;
+                                validContentTypeFlags |= XlsxSheetData.MediaExtentionJpg;
                                 break;
                             case "gif":
-                                validContentTypeFlags |= 2u;
+                                validContentTypeFlags |= XlsxSheetData.MediaExtentionGif;
                                 break;
                             case "emf":
-                                validContentTypeFlags |= 16u;
+                                validContentTypeFlags |= XlsxSheetData.MediaExtentionEmf;
                                 break;
                             case "wmf":
-                                validContentTypeFlags |= 8u;
+                                validContentTypeFlags |= XlsxSheetData.MediaExtentionWmf;
                                 break;
                             case "tif":
-                                validContentTypeFlags |= 32u;
+                                validContentTypeFlags |= XlsxSheetData.MediaExtentionTiff;
                                 break;
                             case "png":
-                                validContentTypeFlags |= 4u;
+                                validContentTypeFlags |= XlsxSheetData.MediaExtentionPng;
                                 break;
                             case "bin":
-                                validContentTypeFlags |= 16384u;
+                                validContentTypeFlags |= XlsxSheetData.ContentTypePrinterSettings;
                                 if (string.Compare(ct_default.contentType.value, "application/vnd.ms-office.vbaProject") == 0)
                                 {
-                                    validContentTypeFlags |= 32768u;
+                                    validContentTypeFlags |= XlsxSheetData.ContentTypeDefault;
                                 }
                                 break;
                         }

@@ -11,14 +11,14 @@ namespace JalvoRia.Xlsx
 {
 	internal class XlsxSheetData : XlsxDisposable
 	{
-		private const int MediaExtentionJpg = 0x1;
-		private const int MediaExtentionGif = 0x2;
-		private const int MediaExtentionPng = 0x4;
-		private const int MediaExtentionWmf = 0x8;
-		private const int MediaExtentionEmf = 0x10;
-		private const int MediaExtentionTiff = 0x20;
-		private const uint ContentTypePrinterSettings = 0x4000;
-		private const uint ContentTypeDefault = 0x8000;
+		internal const int MediaExtentionJpg = 0x1;
+		internal const int MediaExtentionGif = 0x2;
+		internal const int MediaExtentionPng = 0x4;
+		internal const int MediaExtentionWmf = 0x8;
+		internal const int MediaExtentionEmf = 0x10;
+		internal const int MediaExtentionTiff = 0x20;
+		internal const uint ContentTypePrinterSettings = 0x4000;
+		internal const uint ContentTypeDefault = 0x8000;
 
 		internal XlsxBookData xlsxBookData				= null;
 		internal CT_worksheet worksheet					= null;
