@@ -23,17 +23,17 @@ class Program
     {
         dir = Path.GetFullPath(args.Length > 0 ? args[0] : "out");
         Directory.CreateDirectory(dir);
-        Job1Create();
-        Job2Read();
-        Job3Edit();
-        Job4Names();
-        Job5Drawings();
-        Job6ThemeAndPassword(args.Length > 1 ? args[1] : null, args.Length > 2 ? args[2] : "password");
+        Create();
+        Read();
+        Edit();
+        Names();
+        Drawings();
+        ThemeAndPassword(args.Length > 1 ? args[1] : null, args.Length > 2 ? args[2] : "password");
         return 0;
     }
 
     // 1. Create a book: two sheets, values of each kind, styles, widths/heights, page setup, header/footer.
-    static void Job1Create()
+    static void Create()
     {
         Console.WriteLine("1. create -> create.xlsx");
         using (var x = new XlsxCreator())
@@ -74,7 +74,7 @@ class Program
     }
 
     // 2. Read the book back: values, data types, formats and formatted text, merged cells, data area.
-    static void Job2Read()
+    static void Read()
     {
         Console.WriteLine("2. read create.xlsx");
         using (var x = new XlsxCreator())
@@ -105,7 +105,7 @@ class Program
     }
 
     // 3. Edit structure: rows, columns, copy/paste, clear, sheets; merged cells follow.
-    static void Job3Edit()
+    static void Edit()
     {
         Console.WriteLine("3. edit create.xlsx -> edit.xlsx");
         using (var x = new XlsxCreator())
@@ -146,7 +146,7 @@ class Program
     }
 
     // 4. Names and variable names ("**name" cells) of a template.
-    static void Job4Names()
+    static void Names()
     {
         Console.WriteLine("4. names: template names_template.xlsx -> names.xlsx");
         string template = Path.Combine(dir, "names_template.xlsx");
@@ -209,7 +209,7 @@ class Program
     }
 
     // 5. Drawings: a picture, a line, a shape and a text box, then the drawing read back.
-    static void Job5Drawings()
+    static void Drawings()
     {
         Console.WriteLine("5. drawings -> drawing.xlsx");
         string png = Path.Combine(dir, "picture.png");
@@ -260,7 +260,7 @@ class Program
     }
 
     // 6. A template whose theme colours are used, and a password-protected template.
-    static void Job6ThemeAndPassword(string protectedTemplate, string password)
+    static void ThemeAndPassword(string protectedTemplate, string password)
     {
         Console.WriteLine("6. theme: theme_template.xlsx -> theme.xlsx; password template -> password.xlsx");
         // The template's font 0 is coloured by the theme's accent1 (theme="4"), which its theme sets to 1F3A93.

@@ -3,7 +3,7 @@ Imports System.Linq
 Imports System.Reflection
 Imports EQW_CRX
 
-''' <summary>Project files (issue 6). Save, Save As and the recent items are disabled in evaluation
+''' <summary>Project files. Save, Save As and the recent items are disabled in evaluation
 ''' mode, so their code is called directly.</summary>
 <Collection("Program")>
 Public Class ProjectFileTests

@@ -107,7 +107,7 @@ Public Class WaveTabTests
     End Function
 
     <Fact>
-    Public Sub Job1_Amplification_FromSiteResultsOrFiles()
+    Public Sub Amplification_FromSiteResultsOrFiles()
         RunSta(
             Sub()
                 Dim main As FrmMain = StartMain()
@@ -142,7 +142,7 @@ Public Class WaveTabTests
     End Sub
 
     <Fact>
-    Public Sub Job2_LoadWave_DrawsIt()
+    Public Sub LoadWave_DrawsIt()
         RunSta(
             Sub()
                 Dim f As FrmM_EQWDat = Loaded(2, 3000)
@@ -156,7 +156,7 @@ Public Class WaveTabTests
     End Sub
 
     <Fact>
-    Public Sub Job3_Correct_ScalesTheSpectrumByTargetOverReference()
+    Public Sub Correct_ScalesTheSpectrumByTargetOverReference()
         RunSta(
             Sub()
                 Dim f As FrmM_EQWDat = Loaded(6, 3000)
@@ -174,7 +174,7 @@ Public Class WaveTabTests
     End Sub
 
     <Fact>
-    Public Sub Job4_ExportWaves_CellLayout_ValueAxisThroughExcel()
+    Public Sub ExportWaves_CellLayout_ValueAxisThroughExcel()
         RunSta(
             Sub()
                 Dim f As FrmM_EQWDat = Loaded(4, 2500)
@@ -201,7 +201,7 @@ Public Class WaveTabTests
     End Sub
 
     <Fact>
-    Public Sub Job5_SaveText_ReadsBackThroughTheWaveReader()
+    Public Sub SaveText_ReadsBackThroughTheWaveReader()
         RunSta(
             Sub()
                 Dim f As FrmM_EQWDat = Loaded(4, 2000)
@@ -223,7 +223,7 @@ Public Class WaveTabTests
     End Sub
 
     <Fact>
-    Public Sub Job6_ExportSpectra_RunsThroughExcelAndOpens()
+    Public Sub ExportSpectra_RunsThroughExcelAndOpens()
         RunSta(
             Sub()
                 Dim f As FrmM_EQWDat = Loaded(4, 2000), main As FrmMain = Global.EQW_CRX.My.MyProject.Forms.FrmMain

@@ -61,7 +61,7 @@ namespace JalvoRia.Tests
         }
 
         [Fact]
-        public void Job1_CreateBookWritesValuesStylesAndPageSetup()
+        public void CreateBookWritesValuesStylesAndPageSetup()
         {
             string file = PathOf("create.xlsx");
             using (var x = new XlsxCreator())
@@ -155,7 +155,7 @@ namespace JalvoRia.Tests
         }
 
         [Fact]
-        public void Job2_ReadBookGivesTypesFormatsTextMergesAndDataArea()
+        public void ReadBookGivesTypesFormatsTextMergesAndDataArea()
         {
             string file = MakeBook("read.xlsx");
             using (var x = new XlsxCreator())
@@ -192,7 +192,7 @@ namespace JalvoRia.Tests
         }
 
         [Fact]
-        public void Job3_EditStructureMovesCellsFormulasMergesAndHyperlinks()
+        public void EditStructureMovesCellsFormulasMergesAndHyperlinks()
         {
             string template = MakeBook("edit_template.xlsx");
             EditPart(template, "xl/worksheets/sheet1.xml", doc => doc.Root.Element(M + "pageMargins").AddBeforeSelf(
@@ -237,7 +237,7 @@ namespace JalvoRia.Tests
         }
 
         [Fact]
-        public void Job4_NamesAndVariablesAreFoundAndWritten()
+        public void NamesAndVariablesAreFoundAndWritten()
         {
             string template = PathOf("names_template.xlsx");
             using (var x = new XlsxCreator())
@@ -292,7 +292,7 @@ namespace JalvoRia.Tests
 
         /// <summary>A new cell takes its own style, else its row's, else its column's.</summary>
         [Fact]
-        public void Job5_DrawingsAreWrittenAndReadBack()
+        public void DrawingsAreWrittenAndReadBack()
         {
             string file = PathOf("drawing.xlsx");
             var dv = new DrawValue { lineColor = 0x0000FF, lineWeight = 12700, lineStyle = 1, fillColor = 0xCCFFFF,
