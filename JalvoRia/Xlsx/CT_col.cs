@@ -139,8 +139,6 @@ namespace JalvoRia.Xlsx
     /// </summary>
     internal class CT_cols : XlsxBase
     {
-        private const int MAX_COLUMN = 16383;
-
         public CT_cols()
         {
             // an empty cols element is not valid: leave it out when it has no col
@@ -245,7 +243,7 @@ namespace JalvoRia.Xlsx
         {
             int sx = columnKey.min;
             int ex = columnKey.max < 0 ? sx : columnKey.max;
-            if (sx < 0 || ex < sx || ex > MAX_COLUMN) return null;
+            if (sx < 0 || ex < sx || ex > XlsxShared.MAX_COLUMN) return null;
 
             SplitAt(sx);
             SplitAt(ex + 1);
@@ -313,8 +311,8 @@ namespace JalvoRia.Xlsx
             {
                 CT_col col = (CT_col)mainNodeList[i];
                 if (col.internalMin < rx) continue;
-                if (col.internalMin + count > MAX_COLUMN) { RemoveChild(i, 1); continue; }
-                col.SetRange(col.internalMin + count, System.Math.Min(col.internalMax + count, MAX_COLUMN));
+                if (col.internalMin + count > XlsxShared.MAX_COLUMN) { RemoveChild(i, 1); continue; }
+                col.SetRange(col.internalMin + count, System.Math.Min(col.internalMax + count, XlsxShared.MAX_COLUMN));
             }
             SetModify();
         }

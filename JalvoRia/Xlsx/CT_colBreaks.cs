@@ -369,7 +369,7 @@ namespace JalvoRia.Xlsx
                 return false;
             }
             // The row limit is 1048575 and the column limit 16383; pos outside 1..limit fails.
-            int maxIdx = (this.rowBreakMode == true ? 1048575 : 16383);
+            int maxIdx = (this.rowBreakMode == true ? XlsxShared.MAX_ROW : XlsxShared.MAX_COLUMN);
             if (pos > maxIdx)
             {   // 指定位置が範囲オーバー
                 return false;
@@ -394,7 +394,7 @@ namespace JalvoRia.Xlsx
             cbrk.man.value = "1";
             // max spans the other axis: a row break reaches column 16383, a column break reaches
             // row 1048575.
-            cbrk.max.value = (rowBreakMode == true ? 16383 : 1048575).ToString();
+            cbrk.max.value = (rowBreakMode == true ? XlsxShared.MAX_COLUMN : XlsxShared.MAX_ROW).ToString();
             cbrk.LearnAttribute("id", null, cbrk.id, false, -1);
             cbrk.LearnAttribute("max", null, cbrk.max, false, -1);
             cbrk.LearnAttribute("man", null, cbrk.man, false, -1);

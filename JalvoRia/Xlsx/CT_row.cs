@@ -515,7 +515,7 @@ namespace JalvoRia.Xlsx
 				CT_c cell = (CT_c)mainNodeList[i];
 			 	// For example, with count 3 a cell at 16381 would reach 16384, so it and all
 			 	// following cells are removed.
-			 	if(cell.rx + count > 16383)
+			 	if(cell.rx + count > XlsxShared.MAX_COLUMN)
 			 	{
 			 		removeStart = i;
 			 		removeCount = cnt - i;

@@ -564,7 +564,7 @@ namespace JalvoRia.Xlsx
         {
             var parentSheet = (CT_worksheet)parent;
 
-            ((CT_worksheet)this.parent).xlsxBookData.CalcChainClear((CT_worksheet)this.parent, rx, 0, rx + count - 1, 1048575 );
+            ((CT_worksheet)this.parent).xlsxBookData.CalcChainClear((CT_worksheet)this.parent, rx, 0, rx + count - 1, XlsxShared.MAX_ROW );
 
             if (condense)
             {
@@ -647,7 +647,7 @@ namespace JalvoRia.Xlsx
                 CT_row curRow = (CT_row)this.mainNodeList[index];
                 // A row that would pass the last row (1048575) is dropped, together with every row
                 // after it, since the list is sorted.
-                if (curRow.ry + count > 1048575)
+                if (curRow.ry + count > XlsxShared.MAX_ROW)
                 {
                     removeStartIndex = index;
                     removeCount = maxRow - index;
