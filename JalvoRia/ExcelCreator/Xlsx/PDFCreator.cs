@@ -583,14 +583,11 @@ namespace JalvoRia.ExcelCreator.Xlsx {
 				this.workFileName = Path.GetTempFileName();
 			}
 			try {
-				// Copies the whole stream in one read; any error is swallowed, leaving an empty or
+				// Copies the whole stream from its start; any error is swallowed, leaving an empty or
 				// partial work file that later reads as zero sheets.
-				byte[] bytes = new byte[(int)sourceStream.Length];
 				sourceStream.Position = 0;
-				int read = 0, n;
-				while (read < bytes.Length && (n = sourceStream.Read(bytes, read, bytes.Length - read)) > 0) { read += n; }
 				FileStream writeStream = new FileStream(this.workFileName, FileMode.Create);
-				writeStream.Write(bytes, 0, read);
+				sourceStream.CopyTo(writeStream);
 				writeStream.Close();
 			}
 			catch { }

@@ -36,25 +36,16 @@ namespace JalvoRia.ExcelCreator.Xlsx {
 			string embedName = GetTemporaryFileName();
 
 			// The whole template is copied from the stream's current position, and the position is
-			// then restored so the caller's stream is left where it was. The length is cast to
-			// int, so it must fit in an int.
+			// then restored so the caller's stream is left where it was.
 			long position = templateStream.Position;
-			byte[] templateBuff = new byte[(int)(templateStream.Length - position)];
-			int readTotal = 0;
-			while (readTotal < templateBuff.Length) {
-				int readCount = templateStream.Read(templateBuff, readTotal, templateBuff.Length - readTotal);
-				if (readCount <= 0) {
-					Array.Resize(ref templateBuff, readTotal);
-					break;
-				}
-				readTotal += readCount;
-			}
+			MemoryStream templateBuff = new MemoryStream();
+			templateStream.CopyTo(templateBuff);
 			templateStream.Seek(position, SeekOrigin.Begin);
 			
 
 			try {
 				using (FileStream embedFile = new FileStream(embedName, FileMode.Create)) {
-					embedFile.Write(templateBuff, 0, templateBuff.Length);
+					templateBuff.WriteTo(embedFile);
 					embedFile.Close();
 				}
 			} catch (Exception) {

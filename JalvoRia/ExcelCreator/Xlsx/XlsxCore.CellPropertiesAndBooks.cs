@@ -1332,24 +1332,19 @@ namespace JalvoRia.ExcelCreator.Xlsx
 
 			string embedName = GetTemporaryFileName();
 
-			// The stream is copied using its Length, so it must be seekable and smaller than
-			// int.MaxValue bytes. Its original Position is restored afterwards.
+			// The whole stream is copied from its start, so it must be seekable. Its original
+			// Position is restored afterwards.
 			long num = templateStream.Position;
-			byte[] bytes = new byte[(int)templateStream.Length];
+			MemoryStream bytes = new MemoryStream();
 			templateStream.Seek(0, SeekOrigin.Begin);
-			int readTotal = 0;
-			int readCount;
-			while ((readTotal < bytes.Length) && ((readCount = templateStream.Read(bytes, readTotal, bytes.Length - readTotal)) > 0))
-			{
-				readTotal += readCount;
-			}
+			templateStream.CopyTo(bytes);
 			templateStream.Seek(num, SeekOrigin.Begin);
 
 			try
 			{
 				using (FileStream fileStream = new FileStream(embedName, FileMode.Create))
 				{
-					fileStream.Write(bytes, 0, bytes.Length);
+					bytes.WriteTo(fileStream);
 					fileStream.Close();
 				}
 			}
