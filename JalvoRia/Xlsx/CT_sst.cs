@@ -240,17 +240,7 @@ namespace JalvoRia.Xlsx
 			uniqueCount_difference = _count - _uniqueCount;
 			if ( uniqueCount_difference < 0 ) { uniqueCount_difference = 0; }
 
-			//
-			// Creating Index for Binary Search
-			//
-			if ( mainNodeList.Count > 0 )
-			{
-				for ( i = 0; i < mainNodeList.Count; i++ )
-				{
-					sortedIndex.Add( i );
-				}
-				sortedIndex.Sort( new CT_si_Comparer( mainNodeList, "" ) );
-			}
+			CreateSortedIndex();
 
 			return true;
 		}
@@ -319,17 +309,7 @@ namespace JalvoRia.Xlsx
 			uniqueCount_difference = _count - _uniqueCount;
 			if ( uniqueCount_difference < 0 ) { uniqueCount_difference = 0; }
 
-			//
-			// Creating Index for Binary Search
-			//
-			if ( mainNodeList.Count > 0 )
-			{
-				for ( i = 0; i < mainNodeList.Count; i++ )
-				{
-					sortedIndex.Add( i );
-				}
-				sortedIndex.Sort( new CT_si_Comparer( mainNodeList, "" ) );
-			}
+			CreateSortedIndex();
 
 			reader.Close();
 
@@ -529,6 +509,21 @@ namespace JalvoRia.Xlsx
 			if ( si1.t == null || si1.t.nodeValue == null ) { return 1; }
 			if ( si2.t == null || si2.t.nodeValue == null ) { return -1; }
 			return String.Compare( si1.t.nodeValue, si2.t.nodeValue );
+		}
+
+		/// <summary>
+		/// Creating Index for Binary Search: the loaded entries' indices, sorted by their text.
+		/// </summary>
+		private void CreateSortedIndex()
+		{
+			if ( mainNodeList.Count > 0 )
+			{
+				for ( int i = 0; i < mainNodeList.Count; i++ )
+				{
+					sortedIndex.Add( i );
+				}
+				sortedIndex.Sort( new CT_si_Comparer( mainNodeList, "" ) );
+			}
 		}
 
 		/// <summary>
