@@ -384,16 +384,7 @@ namespace JalvoRia.Xlsx
 					CT_Relationship rel = (CT_Relationship)mainNodeList[i];
 					if (XlsxBaseAttr.IsValid(rel.Id) )
 					{
-						// Only Ids starting with "rId" are counted. Any other Id cannot clash with
-						// the generated "rIdN" form.
-						if (0 == String.Compare("rId", 0, rel.Id.value, 0, 3))
-						{
-							int no = 0;
-							// If the text after "rId" is not a number (as in "rIdW2"), TryParse
-							// leaves no at 0, so that Id does not raise maxId.
-							int.TryParse(rel.Id.value.Substring(3), out no);
-							if (maxId < no) maxId = no;
-						}
+						RaiseMaxId(rel.Id.value);
 					}
 				}
 			}
@@ -428,6 +419,22 @@ namespace JalvoRia.Xlsx
 			return child;
 		}
 
+		/// <summary>
+		/// Raises maxId to the number after "rId" in id. Only Ids starting with "rId" are counted.
+		/// Any other Id cannot clash with the generated "rIdN" form.
+		/// </summary>
+		private void RaiseMaxId(string id)
+		{
+			if (0 == String.Compare("rId", 0, id, 0, 3))
+			{
+				int no = 0;
+				// If the text after "rId" is not a number (as in "rIdW2"), TryParse
+				// leaves no at 0, so that Id does not raise maxId.
+				int.TryParse(id.Substring(3), out no);
+				if (maxId < no) maxId = no;
+			}
+		}
+
 		//
 		//作れるか否かはリンク元の扱い次第
 		//
@@ -442,11 +449,7 @@ namespace JalvoRia.Xlsx
 			// The source Id is copied as is, and maxId is raised past a numeric "rId" suffix. Any
 			// clash with Ids in this collection depends on how the caller uses it.
 			child.Id.value = source.Id.value;
-			if (maxId != -1 && String.Compare("rId", 0, child.Id.value, 0, 3) == 0)
-			{
-				int no;
-				if (int.TryParse(child.Id.value.Substring(3), out no) && maxId < no) maxId = no;
-			}
+			if (maxId != -1) RaiseMaxId(child.Id.value);
 			child.Type.value = source.Type.value;
 			// A null sTarget keeps the source target, so the caller can pass a new target only
 			// when the linked part has moved.
