@@ -215,7 +215,7 @@ Module Cmplx_Tool
     End Sub
     Public Function SaveFile_Wf(ByVal Sr As System.IO.StreamWriter, ByVal sw As Integer)
 
-        ' Any exception, including ACS not yet set, ends writing silently. The return is always 0.
+        ' Any exception, including ACS not yet set, ends writing and returns -1. Success returns 0.
         Try
             Dim n, i As Integer   '表示範囲の指定（１行に収まる範囲）
             Dim strs As String
@@ -230,7 +230,7 @@ Module Cmplx_Tool
                 Sr.WriteLine(strs)
             Next
         Catch ex As Exception
-
+            Return -1
         End Try
         Return 0
     End Function
