@@ -176,7 +176,8 @@ Public Class Draw_Gf
         ' the same offset, so it must change in all of them together.
         yt_x1 = 10
         '//縦軸の描写
-        For base_i = zhy_min To zhy_max
+        ' One pass per decade of the frequency limits; each pass draws the lines up to 10^base_i.
+        For base_i = Int(zhx_min) To Int(zhx_max) + 1
             base_jj = 0
             While (base_jj <= 1)
                 jj = (base_jj * (10 ^ base_i))
@@ -337,10 +338,10 @@ Public Class Draw_Gf
             End If
         Next
 
-        myPen_p.Dispose()
-        font.Dispose()
         sw = 0
 Err_M1:
+        myPen_p.Dispose()
+        font.Dispose()
 
         Return (sw)
     End Function
