@@ -288,9 +288,9 @@ Public Class Draw_Js
             yy1 = yy2
         Next
 
+Err_M1:
         BmPen.Dispose()
         font.Dispose()
-Err_M1:
     End Sub
 
 
@@ -324,7 +324,7 @@ Err_M1:
         Dim B As New SolidBrush(Color.FromArgb(255, MColor))
         Dim font As New Font("ＭＳ Ｐゴシック", 11)
 
-        Pic_bm.DrawString(Moji, font, Brushes.Red, 10, 10)
+        Pic_bm.DrawString(Moji, font, B, 10, 10)
 
         B.Dispose()
         font.Dispose()
