@@ -73,7 +73,6 @@ Module FILE_IO
             File_Open = -1   '  キャンセル（-1)
             Exit Function
         End If
-        BQW.Init()
         '----- ファイル名 -----
         OpenFileName = ""
         ' When SW is 0 the user picks the file. Any other value opens FileName directly, as the
@@ -96,6 +95,7 @@ Module FILE_IO
         Else
             OpenFileName = FileName
         End If
+        BQW.Init()
 
         '----- 初期設定 -----
         Call Init_Include_Data()
@@ -158,14 +158,14 @@ Module FILE_IO
         Call Init_Include_Data()
         ' ﾌｧｲﾙ名分離
         STT_FTITL = "無題.eqw"
+        '----- Cls -----
+        BQW.Init()
         ' 格納構造体
         Call OpenFileAs(STT_PATH & "\New_File.nqw", BQW)
         ' 表示メッセージ
         Main_Txt = NewFileName
         '----- ポジションをクリア -----
         FState.Init()
-        '----- Cls -----
-        BQW.Init()
         STT_FPATH = STT_PATH & "\DATA" ' ﾌｧｲﾙパス
         STT_FTITL = "無題.eqw" ' ﾌｧｲﾙ名
         '----- 最終計算結果を削除 -----
@@ -209,7 +209,7 @@ Module FILE_IO
         ' unpacked.
         Dim SaveFileName As String = "EQW_Data.txt"
         SaveFileName = STT_CPATH & "\" & SaveFileName
-        SaveFileAs(SaveFileName, BQW)
+        If SaveFileAs(SaveFileName, BQW) <> 0 Then Return -1
         Return 0
     End Function
     Private Function File_Open_Data(ByRef BQW As EQW_Data)
@@ -222,7 +222,9 @@ Module FILE_IO
 
     Private Sub File_Save_and_Zip_cmp(ByVal StrFileName As String)
 
-        Call Data_Save_File(EQW)
+        If Data_Save_File(EQW) <> 0 Then
+            Throw New IOException("設定ファイルを書き込めませんでした。")
+        End If
         '
         Call Data_Save_File_Gf(EQW.GFL.Gfi, 0)
         Call Data_Save_File_Gf(EQW.GFL.EFc(0), 1)
@@ -645,6 +647,7 @@ Module FILE_IO
 
             FState.Init()
         Catch ems As Exception
+            Return -1
         End Try
         Return 0
     End Function

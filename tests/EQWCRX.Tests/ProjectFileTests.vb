@@ -34,8 +34,9 @@ Public Class ProjectFileTests
         Return P(name)
     End Function
 
-    ''' <summary>Types a name into the dialog's next showing and presses Save/Open. It starts in Dir:
-    ''' Mono's dialog refuses to save while sitting in a folder that is gone.</summary>
+    ''' <summary>Types a name into the dialog's next showing and presses Save/Open; with no name it
+    ''' presses Cancel once the dialog runs (pressed as it shows, Mono keeps the last result). It
+    ''' starts in Dir: Mono's dialog refuses to save while sitting in a folder that is gone.</summary>
     Private Shared Sub Answer(dlg As CommonDialog, name As String)
         STT_FPATH = Dir : STT_GPATH = Dir : STT_JPATH = Dir
         Dim form = CType(GetType(CommonDialog).GetField("form", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dlg), Form)
@@ -44,6 +45,7 @@ Public Class ProjectFileTests
                 If Not form.Visible Then Return
                 RemoveHandler form.VisibleChanged, h
                 Dim all = AllControls(form)
+                If name Is Nothing Then form.BeginInvoke(Sub() Click(all.OfType(Of Button)().First(Function(b) b.Text = "Cancel"))) : Return
                 all.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = name
                 Click(all.OfType(Of Button)().First(Function(b) b.Text = "Save" OrElse b.Text = "Open"))
             End Sub
@@ -162,6 +164,10 @@ Public Class ProjectFileTests
             Assert.True(q.Opt_gm014.Checked)
             main.ToolBt(1).PerformClick() : Pump()
             Assert.False(FState.Dirty)
+
+            Answer(F.FrmMain.OpenFileDialog1, Nothing)              ' a cancelled Open keeps the project
+            main.MenuItem_Open.PerformClick() : Pump()
+            Assert.Equal({8192L, 3000L}, {EQW.GFL.Gfi.ng, EQW.JWL.Jws.ng})
         End Sub)
     End Sub
 
