@@ -81,8 +81,8 @@ Exit_Open_File_Gf:
     'サイト特性ファイルオープン
     Function Open_File_Gfs(ByRef Gf As GF_Data, ByVal OpenFileName As String, ByVal sw As Integer, ByVal dsw As Integer)
 
-        ' Returns 1 when the line count is wrong, else 0. Read errors are caught, so a file that
-        ' passes the count check always returns 0, even if it is only partly read.
+        ' Returns 1 when the line count is wrong or reading fails partway, else 0. Read errors are
+        ' caught and return 1.
         Dim ng As Integer
         ng = Open_File_LineCount(OpenFileName)
 
@@ -108,8 +108,7 @@ Exit_Open_File_Gf:
                 sr.ReadLine()
 
                 Do While sr.Peek() > -1
-                    ' A line without a comma throws on criteria(1). The catch then ends reading at
-                    ' that line.
+                    ' A line without a comma throws on criteria(1), and the catch refuses the file.
                     criteria = sr.ReadLine().Split(",")
 
                     ' Val gives 0 for text that does not start with a number, so a bad field reads
@@ -120,6 +119,7 @@ Exit_Open_File_Gf:
                 Loop
             End Using
         Catch ex As Exception
+            Open_File_Gfs = 1 : Exit Function
         End Try
         Gf.SW = 0
         Open_File_Gfs = 0
@@ -159,7 +159,7 @@ Exit_Open_File_Gf:
 
     ''' <summary>
     ''' Writes the title mj, then "fx,Gf" per point with 12 decimals, so 0.5 becomes
-    ''' "0.500000000000". Write errors are caught and the result is always 0.
+    ''' "0.500000000000". Write errors are caught and return 1, otherwise the result is 0.
     ''' </summary>
     Function Save_File_Gfs(ByVal Gf As GF_Data, ByVal SaveFileName As String, ByVal mj As String)
 
@@ -178,6 +178,7 @@ Exit_Open_File_Gf:
 
             End Using
         Catch ex As Exception
+            Save_File_Gfs = 1 : Exit Function
         End Try
         Save_File_Gfs = 0
     End Function
@@ -242,7 +243,9 @@ Exit_Open_File_Gf:
             StrFileName = Set_Gf_FileName(Index)
             StrFileName = STT_CPATH + "\" + StrFileName
 
-            Call Save_File_Gfs(Gf, StrFileName, Set_Gf_Mj(Index))
+            If Save_File_Gfs(Gf, StrFileName, Set_Gf_Mj(Index)) <> 0 Then
+                Data_Save_File_Gf = 1 : Exit Function
+            End If
             Data_Save_File_Gf = 0
         End If
 
@@ -260,7 +263,9 @@ Exit_Open_File_Gf:
 
             ' The working copy is written first and then copied out, so both files end up the
             ' same. The destination is overwritten.
-            Call Save_File_Gfs(Gf, FileName, Set_Gf_Mj(Index))
+            If Save_File_Gfs(Gf, FileName, Set_Gf_Mj(Index)) <> 0 Then
+                Save_and_Copy_File_Gf = 1 : Exit Function
+            End If
             System.IO.File.Copy(FileName, StrFileName, True)
             Save_and_Copy_File_Gf = 0
         End If

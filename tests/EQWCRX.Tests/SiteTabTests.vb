@@ -230,6 +230,7 @@ Public Class SiteTabTests
             name = "kept"
             Assert.Equal(-1, FILE_IO_Gf.File_Open_Gf(1, 1, g, Csv("d.csv", 1000, D, Site), name))
             Assert.Equal(-1, FILE_IO_Gf.File_Open_Gf(1, 1, g, Csv("e.csv", 8191, D, Site), name))
+            Assert.Equal(-1, FILE_IO_Gf.File_Open_Gf(1, 1, g, Write("f.csv", "title", Enumerable.Range(1, 8192).Select(Function(i) If(i = 100, "0.6", i & ",1"))), name))   ' a line without its comma
             Assert.Equal("kept", name)
             ' Dragging a refused file over graph 1 shows the count message in red instead of the graph.
             Run(f, "Pic_gm00_DragEnter", f.Pic_gm00, Drop(Path.Combine(Dir, "d.csv")))
