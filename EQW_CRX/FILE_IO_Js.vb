@@ -111,7 +111,7 @@ Exit_File_Open_Js:
 
     ''' <summary>
     ''' Writes the title mj, then one acceleration per line with 12 decimals. Write errors are
-    ''' caught.
+    ''' caught and return 1.
     ''' </summary>
     Function Save_File_JWv(ByVal Wv As JW_Data, ByVal SaveFileName As String, ByVal mj As String)
 
@@ -127,6 +127,7 @@ Exit_File_Open_Js:
 
             End Using
         Catch ex As Exception
+            Save_File_JWv = 1 : Exit Function
         End Try
         Save_File_JWv = 0
 
@@ -189,7 +190,7 @@ Exit_File_Open_Js:
             StrFileName = Set_Wv_FileName(Index)
             StrFileName = STT_CPATH + "\" + StrFileName
 
-            Call Save_File_JWv(Wv, StrFileName, Set_Wv_Mj(Index))
+            If Save_File_JWv(Wv, StrFileName, Set_Wv_Mj(Index)) <> 0 Then Data_Save_File_Wv = 1 : Exit Function
             Data_Save_File_Wv = 0
         End If
 
@@ -204,7 +205,7 @@ Exit_File_Open_Js:
             FileName = Set_Wv_FileName(Index)
             FileName = STT_CPATH + "\" + FileName
 
-            Call Save_File_JWv(Wv, FileName, Set_Wv_Mj(Index))
+            If Save_File_JWv(Wv, FileName, Set_Wv_Mj(Index)) <> 0 Then Save_and_Copy_File_Wv = 1 : Exit Function
             ' The working copy is written first and then copied out, overwriting the destination.
             System.IO.File.Copy(FileName, StrFileName, True)
 
@@ -322,7 +323,7 @@ Exit_File_Open_Js:
 
         If FileName <> "" Then
 
-            Call Save_File_Js(Wv, FileName)
+            If Save_File_Js(Wv, FileName) <> 0 Then File_SaveAs_Js = 0 : GoTo Exit_File_Save_As_Js
 
         Else
             File_SaveAs_Js = 0 : GoTo Exit_File_Save_As_Js
@@ -349,6 +350,7 @@ Exit_File_Save_As_Js:
                 Next
             End Using
         Catch ex As Exception
+            Save_File_Js = 1 : Exit Function
         End Try
         Save_File_Js = 0
 
@@ -362,9 +364,10 @@ Exit_File_Save_As_Js:
 
         Try
             Using sr As StreamWriter = New StreamWriter(SaveFileName, False, System.Text.Encoding.GetEncoding("Shift-JIS"))
-                Call SaveFile_Wf(sr, sw)
+                If SaveFile_Wf(sr, sw) <> 0 Then Save_File_ACS = 1 : Exit Function
             End Using
         Catch ex As Exception
+            Save_File_ACS = 1 : Exit Function
         End Try
         Save_File_ACS = 0
 
