@@ -80,7 +80,7 @@ Module FileCreate
                                     r = sr.ReadLine()
                                     ' A content line equal to FILE_END ends the record early, so
                                     ' packed files must not contain one.
-                                    If r = "FILE_END" Then
+                                    If r Is Nothing OrElse r = "FILE_END" Then
                                         sw.Close()
                                         Exit While
                                     End If
@@ -117,6 +117,10 @@ Module FileCreate
 
         Try
             Dim r As String
+            Dim content As String
+            Using sr As New System.IO.StreamReader(OpenFileName, System.Text.Encoding.GetEncoding("Shift-JIS"))
+                content = sr.ReadToEnd
+            End Using
             '(“à•”) @FILENAME FILEDATA START/END
             '×¯À@@@@™°Ã¨@@@@@Â³Ò°¼Þ
             r = "FILE_START"
@@ -124,12 +128,12 @@ Module FileCreate
             r = OpenFileName
             Wr.WriteLine(r)
 
-            Using sr As New System.IO.StreamReader(OpenFileName, System.Text.Encoding.GetEncoding("Shift-JIS"))
-
-                r = sr.ReadToEnd
+            r = content
+            If r.EndsWith(vbLf) OrElse r.EndsWith(vbCr) Then
+                Wr.Write(r)
+            Else
                 Wr.WriteLine(r)
-
-            End Using
+            End If
             r = "FILE_END"
             Wr.WriteLine(r)
             r = ""
