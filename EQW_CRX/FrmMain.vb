@@ -442,7 +442,9 @@ Public Class FrmMain
 
         If SP_MODE <> -1 Then
             Call ChkEQWData()
-            Call SaveCheck(FState.Dirty)
+            If (CInt(SaveCheck(FState.Dirty)) = 2) Then
+                Exit Sub
+            End If
         End If
         ' WaitForExit blocks the UI until the updater ends.
         Dim p As Process = Process.Start("AutoVerUp.exe")
