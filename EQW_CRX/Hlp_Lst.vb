@@ -74,6 +74,7 @@ Module Hlp_Lst
 
             End Using
         Catch ex As Exception
+            MsgBox("HTML_EXE_PATH の保存に失敗しました。" & vbCrLf & ex.Message, MsgBoxStyle.Exclamation)
         End Try
     End Sub
 
