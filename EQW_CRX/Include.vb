@@ -6,10 +6,10 @@ Module Include
     ''' </summary>
     Public Const PROCESS_QUERY_INFORMATION = 1024 'Windowsから情報を取得するのに使用するパラメ－タ
     'Excelの起動確認
-    Declare Function GetExitCodeProcess& Lib "kernel32" (ByVal hProcess As Long, _
-    ByVal lpExitCode As Long)
-    Declare Function OpenProcess& Lib "kernel32" (ByVal dwDesiredAccess As Long, ByVal bInheritHandle As Long, _
-    ByVal dwProcessId As Long)
+    Declare Function GetExitCodeProcess% Lib "kernel32" (ByVal hProcess As Integer, _
+    ByRef lpExitCode As Integer)
+    Declare Function OpenProcess% Lib "kernel32" (ByVal dwDesiredAccess As Integer, ByVal bInheritHandle As Integer, _
+    ByVal dwProcessId As Integer)
     'Object検索
     Declare Function GetDesktopWindow Lib "user32" () As Integer
     'ShellからWeb起動
