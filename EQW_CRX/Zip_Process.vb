@@ -28,8 +28,22 @@ Module Zip_Process
             File.Copy(ZipFileName, savFileNAME, True)
 
             Threading.Thread.Sleep(1000)
-            ' ExtractToDirectory throws if a file being extracted already exists in STT_CPATH.
-            ZipFile.ExtractToDirectory(savFileNAME, STT_CPATH)
+            ' Each entry is extracted over any file of the same name already in STT_CPATH.
+            Dim basePath As String = Path.GetFullPath(STT_CPATH).TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar
+            Using archive As ZipArchive = ZipFile.OpenRead(savFileNAME)
+                For Each entry As ZipArchiveEntry In archive.Entries
+                    Dim destPath As String = Path.GetFullPath(Path.Combine(basePath, entry.FullName))
+                    If Not destPath.StartsWith(basePath, StringComparison.OrdinalIgnoreCase) Then
+                        Throw New IOException("Entry is outside the destination directory: " & entry.FullName)
+                    End If
+                    If String.IsNullOrEmpty(entry.Name) Then
+                        Directory.CreateDirectory(destPath)
+                    Else
+                        Directory.CreateDirectory(Path.GetDirectoryName(destPath))
+                        entry.ExtractToFile(destPath, True)
+                    End If
+                Next
+            End Using
         End If
     End Sub
 End Module
