@@ -128,11 +128,10 @@ Module FileCreate
             r = OpenFileName
             Wr.WriteLine(r)
 
-            r = content
-            If r.EndsWith(vbLf) OrElse r.EndsWith(vbCr) Then
-                Wr.Write(r)
+            If content.EndsWith(vbLf) OrElse content.EndsWith(vbCr) Then
+                Wr.Write(content)
             Else
-                Wr.WriteLine(r)
+                Wr.WriteLine(content)
             End If
             r = "FILE_END"
             Wr.WriteLine(r)
