@@ -3,6 +3,10 @@ using System.IO.Compression;
 using System.Linq;
 using System.Xml.Linq;
 
+// One test at a time: Mono's libgdiplus is not safe for GDI+ work on several threads at once (the
+// PDF tests' text measuring then fails with OutOfMemory or crashes the run).
+[assembly: Xunit.CollectionBehavior(DisableTestParallelization = true)]
+
 namespace JalvoRia.Tests
 {
     /// <summary>The package names and part helpers the library tests share.</summary>
