@@ -96,7 +96,7 @@ Module FileCreate
         End If
     End Sub
 
-    Private Function IsInsideFolder(ByVal path As String, ByVal baseFolder As String) As Boolean
+    Friend Function IsInsideFolder(ByVal path As String, ByVal baseFolder As String) As Boolean
         ' The trailing separator stops a sibling folder with the same name prefix from matching.
         ' GetFullPath resolves ".." segments first.
         Dim basePath As String = System.IO.Path.GetFullPath(baseFolder & "\")

@@ -29,11 +29,10 @@ Module Zip_Process
 
             Threading.Thread.Sleep(1000)
             ' Each entry is extracted over any file of the same name already in STT_CPATH.
-            Dim basePath As String = Path.GetFullPath(STT_CPATH).TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar
             Using archive As ZipArchive = ZipFile.OpenRead(savFileNAME)
                 For Each entry As ZipArchiveEntry In archive.Entries
-                    Dim destPath As String = Path.GetFullPath(Path.Combine(basePath, entry.FullName))
-                    If Not destPath.StartsWith(basePath, StringComparison.OrdinalIgnoreCase) Then
+                    Dim destPath As String = Path.Combine(STT_CPATH, entry.FullName)
+                    If Not IsInsideFolder(destPath, STT_CPATH) Then
                         Throw New IOException("Entry is outside the destination directory: " & entry.FullName)
                     End If
                     If String.IsNullOrEmpty(entry.Name) Then
