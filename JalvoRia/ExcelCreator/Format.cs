@@ -9,8 +9,8 @@ namespace JalvoRia.ExcelCreator
     {
         static string[] ssPlace1 = { "", "十", "百", "千", "万", "十", "百", "千", "億", "十", "百", "千", "兆", "十", "百", "千" };
         static string[] ssPlace2 = { "", "拾", "百", "阡", "萬", "拾", "百", "阡", "億", "拾", "百", "阡", "兆", "拾", "百", "阡" };
-        static string[] ssNum1 = { "", "一", "二", "三", "四", "五", "六", "七", "八", "九", "十" };
-        static string[] ssNum2 = { "", "壱", "弐", "参", "四", "伍", "六", "七", "八", "九", "拾" };
+        static string[] ssNum1 = { "〇", "一", "二", "三", "四", "五", "六", "七", "八", "九", "十" };
+        static string[] ssNum2 = { "〇", "壱", "弐", "参", "四", "伍", "六", "七", "八", "九", "拾" };
         static string[] ssNum3 = { "０", "１", "２", "３", "４", "５", "６", "７", "８", "９" };
 
         static ColorTable[] colorTable =
@@ -762,9 +762,9 @@ namespace JalvoRia.ExcelCreator
             }
 
 
-            // A section with no tokens shows nothing for text, or for zero in a section other than
-            // the first. The ii range check then picks a short E form.
-            if (aList.Count == 1 && dbNum == 0)
+            // A section with no tokens, not General, shows nothing for text, or for zero in a
+            // section other than the first. The ii range check then picks a short E form.
+            if (aList.Count == 2 && dbNum == 0 && !GeneralFlg)
             {
                 if (sourceString[0] != 0x01 || orgValue == 0 && sec != 0)
                 {
@@ -895,7 +895,7 @@ namespace JalvoRia.ExcelCreator
                         }
                         break;
                     case 3:
-                        if (tmp[ij] == TYPE_NUM)
+                        if (ij < tmp.Length && tmp[ij] == TYPE_NUM)
                         {
                             str = SetDBNum3(tmp.Substring(ij), dbNum);
                         }
@@ -1151,7 +1151,7 @@ namespace JalvoRia.ExcelCreator
                                 strPart = SetDBNum(strYear, fnDate.GetWareki(), dbNum);
                                 break;
                             case 3:
-                                strPart = SetDBNum3(strYear, dbNum);
+                                strPart = SetDBNum3(strYear, 0);
                                 break;
                             default:
                                 strPart = strYear;
@@ -1332,7 +1332,7 @@ namespace JalvoRia.ExcelCreator
                                 strPart = SetDBNum(strTime, hour, dbNum);
                                 break;
                             case 3:
-                                strPart = SetDBNum3(strTime, dbNum);
+                                strPart = SetDBNum3(strTime, 0);
                                 break;
                             default:
                                 strPart = strTime;
@@ -1358,7 +1358,7 @@ namespace JalvoRia.ExcelCreator
                                 strPart = SetDBNum(strTime, fnDate.internalMinute, dbNum);
                                 break;
                             case 3:
-                                strPart = SetDBNum3(strTime, dbNum);
+                                strPart = SetDBNum3(strTime, 0);
                                 break;
                             default:
                                 strPart = strTime;
@@ -1384,7 +1384,7 @@ namespace JalvoRia.ExcelCreator
                                 strPart = SetDBNum(strTime, fnDate.internalSecond, dbNum);
                                 break;
                             case 3:
-                                strPart = SetDBNum3(strTime, dbNum);
+                                strPart = SetDBNum3(strTime, 0);
                                 break;
                             default:
                                 strPart = strTime;

@@ -1189,8 +1189,9 @@ namespace JalvoRia.ExcelCreator.Xlsx
 
             // Format.FormatString marks its result with a leading control character; when it is
             // non-zero and the input was numeric (the prefix added above) or the marker is 2, that
-            // first character is stripped so the caller gets only display text.
-            if (ret[0] != 0)
+            // first character is stripped so the caller gets only display text. An empty result
+            // (a section that shows nothing) has no marker.
+            if (ret.Length > 0 && ret[0] != 0)
             {
                 if ((dataType == 2) || (dataType == 3) || (ret[0] == 2))
                 {
