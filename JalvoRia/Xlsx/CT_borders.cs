@@ -1,7 +1,6 @@
 using System;
 using System.Xml;
 using System.Collections.Generic;
-using System.Runtime.CompilerServices;
 
 namespace JalvoRia.Xlsx
 {
@@ -171,8 +170,9 @@ namespace JalvoRia.Xlsx
             return cnt;
         }
         /// <summary>
-        /// Returns 0 only when the diagonal flags match and all seven edges are the same
-        /// BorderDefine objects by reference; anything else returns -1 or 1 by diagonal flags, then identity.
+        /// Returns 0 only when the diagonal flags match and all seven edges have the same style
+        /// and colour; anything else returns -1 or 1 by diagonal flags, then each edge's style
+        /// and colour.
         /// </summary>
         internal override int ChildCompare(XlsxBase item1, XlsxBase item2)
         {
@@ -184,7 +184,9 @@ namespace JalvoRia.Xlsx
             // vertical, horizontal, diagonal).
             for (int loop=0; loop < 7; loop++)
             {
-                if (!object.ReferenceEquals(bder.borderKey.pos[loop], key.borderKey.pos[loop])) return RuntimeHelpers.GetHashCode(bder.borderKey.pos[loop]) < RuntimeHelpers.GetHashCode(key.borderKey.pos[loop]) ? -1 : 1;
+                if (bder.borderKey.pos[loop].styleNo != key.borderKey.pos[loop].styleNo) return bder.borderKey.pos[loop].styleNo < key.borderKey.pos[loop].styleNo ? -1 : 1;
+                int cmp = ColorDefine.Compare(bder.borderKey.pos[loop].col, key.borderKey.pos[loop].col);
+                if (cmp != 0) return cmp;
             }
             return 0;
         }

@@ -64,30 +64,30 @@ namespace JalvoRia.Xlsx
 		}
 
 		/// <summary>
-		/// Returns only 0 or 1, so it tells equal from unequal but gives no ordering. Unsigned
-		/// differences wrap yet stay nonzero whenever values differ.
+		/// Returns 0 for the same colour, else -1 or 1 by the first field that differs, so sorted
+		/// tables searched by colour find their entries.
 		/// </summary>
 		internal static int Compare(ColorDefine item1, ColorDefine item2)
 		{
 			if ((item1.validFlgs - item2.validFlgs) != 0)
 			{
-				return 1;
+				return item1.validFlgs < item2.validFlgs ? -1 : 1;
 			}
 			if ((item1.indexed - item2.indexed) != 0)
 			{
-				return 1;
+				return item1.indexed < item2.indexed ? -1 : 1;
 			}
 			if ((item1.rgb - item2.rgb) != 0)
 			{
-				return 1;
+				return item1.rgb < item2.rgb ? -1 : 1;
 			}
 			if ((item1.theme - item2.theme) != 0)
 			{
-				return 1;
+				return item1.theme < item2.theme ? -1 : 1;
 			}
 			if ((item1.tint - item2.tint) != 0)
 			{
-				return 1;
+				return item1.tint < item2.tint ? -1 : 1;
 			}
 			return 0;
 		}
