@@ -286,7 +286,8 @@ internal class CT_lnRef : XlsxBase
         /// <returns>パレットキー参照色定義</returns>
         internal CT_schemeClr CreateSchemeClr(string tagName, XlsxDrawValue drawValue)
         {
-            // drawValue is ignored here, unlike the solidFill version. val is always "0".
+            // With no draw value, or a key of zero or less, the dummy "0" stays, as in the
+            // solidFill version.
             CT_schemeClr schemeClr = new CT_schemeClr();
             schemeClr.val = new XlsxBaseAttr();
             schemeClr.SetParent(this, tagName);
@@ -296,6 +297,10 @@ internal class CT_lnRef : XlsxBase
 
             // 属性
             schemeClr.val.value = "0";
+            if (drawValue != null && drawValue.solidFill.schemeClr_val > 0)
+            {
+                schemeClr.val.value = ST_SchemeColorVal.GetName(drawValue.solidFill.schemeClr_val);
+            }
 
             // Register val so it is written out.
             schemeClr.LearnAttribute("val", null, schemeClr.val);
