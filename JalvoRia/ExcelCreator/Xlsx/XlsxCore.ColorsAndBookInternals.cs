@@ -238,8 +238,8 @@ namespace JalvoRia.ExcelCreator.Xlsx
 			int rt;
 			if (this.colorPalettes != null)
 			{	// [BOOK] パレットの色で指定されている時
-				// Color.ToArgb includes the alpha byte in bits 24-31 of this value.
-				rt = this.colorPalettes[index].ToArgb();
+				// Color.ToArgb gives 0xAARRGGBB; it is turned into 0xBBGGRR as the other branches.
+				rt = Tools.GetColorRGB(this.colorPalettes[index].ToArgb());
 				return (UInt32)rt;
 			}
 

@@ -131,14 +131,14 @@ namespace JalvoRia.ExcelCreator.Xlsx
             {
 
                 CT_rgbColor pal = xlsxBookInfo.xlsxBookData.GetPalette(i);
-                // The hex value keeps red in the lowest byte, then green, then blue, so each
-                // channel is shifted down and masked by _MAX_FORMAT before being handed to
+                // The hex value (ARGB) keeps blue in the lowest byte, then green, then red, so
+                // each channel is shifted down and masked by _MAX_FORMAT before being handed to
                 // Color.FromArgb with full alpha.
                 int col = (int)XlsxShared.hexToUint(pal.rgb.value);
                 colorPalettes[i] = Color.FromArgb(_MAX_FORMAT
-                                                  , col & _MAX_FORMAT
+                                                  , (col >> 16) & _MAX_FORMAT
                                                   , (col >> 8) & _MAX_FORMAT
-                                                  , (col >> 16) & _MAX_FORMAT);
+                                                  , col & _MAX_FORMAT);
             }
             return colorPalettes;
         }
