@@ -29,6 +29,11 @@ namespace JalvoRia.Xlsx
 		internal bool isValid;
 		internal List<XlsxStr> mainNodeList = new List<XlsxStr>( 16 * 1024 );
 		internal SortedDictionary<string, int> sortedDictionary = new SortedDictionary<string, int>();
+		/// <summary>
+		/// Indices given out so far: the loaded entries, duplicates and entries without text
+		/// included, then the added strings.
+		/// </summary>
+		internal int tableCount;
 
 		public CS_sst() :  base()
 		{
@@ -52,7 +57,7 @@ namespace JalvoRia.Xlsx
 
 		/// <summary>
 		/// A null string returns -1. A known string returns its stored index. A new string gets the
-		/// current entry count, so "a", "b", "a" yields 0, 1, 0.
+		/// next table index, so "a", "b", "a" yields 0, 1, 0.
 		/// </summary>
 		internal int SearchNo( string s )
 		{
@@ -67,7 +72,7 @@ namespace JalvoRia.Xlsx
 				return sortedDictionary[s];
 			}
 
-			count = sortedDictionary.Count;
+			count = tableCount++;
 			sortedDictionary.Add( s, count );
 
 			return count;
@@ -332,7 +337,7 @@ namespace JalvoRia.Xlsx
 
 			// Strings may live either as child entries or only in the dictionary, depending on the
 			// mode, so the larger count is written.
-			int number = Math.Max( GetMainChildCount(), sst.sortedDictionary.Count );
+			int number = Math.Max( GetMainChildCount(), sst.tableCount );
 			if ( XlsxBaseAttr.IsValid( uniqueCount ) == false )
 			{
 				uniqueCount = new XlsxBaseAttr();
@@ -373,7 +378,7 @@ namespace JalvoRia.Xlsx
 				return true;
 			}
 
-			int number = Math.Max( GetMainChildCount(), sst.sortedDictionary.Count );
+			int number = Math.Max( GetMainChildCount(), sst.tableCount );
 
 			// Missing attributes are created so that both counts are always written.
 			if ( XlsxBaseAttr.IsValid( uniqueCount ) == false )
@@ -418,7 +423,7 @@ namespace JalvoRia.Xlsx
 			{
 				// The dictionary is filled lazily from the loaded entries. Collapsed entries use
 				// vValue. A duplicate text keeps the first index it was seen at.
-				if ( sst.sortedDictionary.Count < count )
+				if ( sst.tableCount < count )
 				{
 					for ( i = 0; i < count; i++ )
 					{
@@ -442,6 +447,7 @@ namespace JalvoRia.Xlsx
 							sst.sortedDictionary.Add( key, i );
 						}
 					}
+					sst.tableCount = count;
 				}
 
 				return sst.SearchNo( s );

@@ -683,11 +683,13 @@ namespace JalvoRia.Xlsx
                     int sstCount = cS_sst.mainNodeList.Count;
                     int mainCount = count;
 
-                    // Only strings past the entries already written from mainNodeList are emitted
-                    // here, so the shared-string table in CS_sst can grow beyond the parsed si
-                    // nodes. With 3 parsed entries and 5 table strings, j runs over 3 and 4.
-                    for (int j = mainCount; j < sstCount; ++j)
+                    // Only strings whose index is past the entries already written from
+                    // mainNodeList are emitted here, so the shared-string table in CS_sst can grow
+                    // beyond the parsed si nodes. With 3 parsed entries and 5 table strings, the
+                    // strings with index 3 and 4 are written.
+                    for (int j = 0; j < sstCount; ++j)
                     {
+                        if (cS_sst.mainNodeList[j].orgTblNo < mainCount) continue;
                         string buff = cS_sst.mainNodeList[j].s;
 
                         int buffLength = buff.Length;

@@ -2278,7 +2278,7 @@ namespace JalvoRia.Xlsx
             // are found by a linear search on value.
             if (index >= xlsxSharedStrings.sst.GetMainChildCount())
             {
-                if (index >= xlsxSharedStrings.sst.sst.sortedDictionary.Count)
+                if (index >= xlsxSharedStrings.sst.sst.tableCount)
                 {
                     return null;
                 }
