@@ -79,6 +79,7 @@ namespace JalvoRia.Tests
                 x.Pos(0, 0).Pattern = Pattern.Solid;
                 x.Pos(0, 0).HorizontalAlignment = HorizontalAlignment.Center;
                 x.Pos(0, 0, 1, 1).Box(BorderStyle.Thin, BoxType.Box, xlColor.Red);
+                x.Pos(2, 2, 3, 3).Box(BorderStyle.Thin, BoxType.Box, xlColor.Red);
                 x.Pos(0, 0).ColWidth = 20;
                 x.Pos(0, 0).RowHeight = 30;
                 x.PageMode(9, 80, 0, 10, 10);
@@ -116,6 +117,8 @@ namespace JalvoRia.Tests
             Assert.Equal("thin", (string)border.Element(M + "left").Attribute("style"));
             Assert.Equal("thin", (string)border.Element(M + "top").Attribute("style"));
             Assert.Null(border.Element(M + "right").Attribute("style"));
+            var xfC3 = styles.Root.Element(M + "cellXfs").Elements(M + "xf").ElementAt(int.Parse((string)Cell(sheet, "C3").Attribute("s")));
+            Assert.Equal((string)xf.Attribute("borderId"), (string)xfC3.Attribute("borderId"));   // the same corner of the second box
 
             // ... and the book reads back
             using (var x = new XlsxCreator())
@@ -158,9 +161,12 @@ namespace JalvoRia.Tests
         public void ReadBookGivesTypesFormatsTextMergesAndDataArea()
         {
             string file = MakeBook("read.xlsx");
+            EditPart(file, "xl/styles.xml", doc => doc.Root.Add(new XElement(M + "colors", new XElement(M + "indexedColors",
+                Enumerable.Range(0, 64).Select(n => new XElement(M + "rgbColor", new XAttribute("rgb", n == 8 ? "FF112233" : "FF000000")))))));
             using (var x = new XlsxCreator())
             {
                 x.ReadBook(file);
+                Assert.Equal(Color.FromArgb(0x11, 0x22, 0x33), x.GetColorPalette()[8]);   // a custom palette, ARGB in the file
                 x.SheetNo = 0;
                 var text = new System.Collections.Generic.Dictionary<string, (int type, string text)>();
                 int cx = 0, cy = 0, xf = 0, type = 0, i = 0, next = 0;
@@ -253,6 +259,7 @@ namespace JalvoRia.Tests
                 new XElement(M + "definedName", new XAttribute("name", "Total"), "Data!$B$6"),
                 new XElement(M + "definedName", new XAttribute("name", "Area"), "Data!$A$1:$B$2,Data!$D$1:$D$3"),
                 new XElement(M + "definedName", new XAttribute("name", "Spare"), "Data!$F$1"))));
+            EditPart(template, "xl/sharedStrings.xml", doc => doc.Root.Add(new XElement(M + "si", new XElement(M + "t", "**value"))));  // a duplicate text
 
             string file = PathOf("names.xlsx");
             using (var x = new XlsxCreator())
@@ -387,6 +394,8 @@ namespace JalvoRia.Tests
         [InlineData(3.14159, "", "3.14159", -1)]
         [InlineData(42, "000", "042", -1)]
         [InlineData(12.5, "0.0\" kg\"", "12.5 kg", -1)]
+        [InlineData(5, "[DBNum3]General", "５", -1)]
+        [InlineData(10.05, "[DBNum1]General", "十.〇五", -1)]
         // dates and times
         [InlineData(43586, "yyyy/m/d", "2019/5/1", -1)]
         [InlineData(43586.75, "yyyy-mm-dd hh:mm:ss", "2019-05-01 18:00:00", -1)]
@@ -394,6 +403,7 @@ namespace JalvoRia.Tests
         [InlineData(43586, "m\"月\"d\"日\"(aaa)", "5月1日(水)", -1)]
         [InlineData(1.5, "[h]:mm", "36:00", -1)]
         [InlineData(60, "yyyy/m/d", "1900/2/29", -1)]
+        [InlineData(43586.75, "[DBNum3]ge\"年\"h:mm", "R１年１８:００", -1)]
         // Japanese era
         [InlineData(43586, "ggge\"年\"m\"月\"d\"日\"", "令和1年5月1日", -1)]
         [InlineData(43585, "gee.mm.dd", "H31.04.30", -1)]
@@ -402,6 +412,7 @@ namespace JalvoRia.Tests
         [InlineData(5, "0;[Red]-0;\"zero\"", "5", -1)]
         [InlineData(-5, "0;[Red]-0;\"zero\"", "-5", 10)]
         [InlineData(0, "0;[Red]-0;\"zero\"", "zero", -1)]
+        [InlineData(0, "0;-0;", "", -1)]
         [InlineData(-5, "[Blue]0;[Color10]0", "5", 17)]
         [InlineData(150, "[>=100][Blue]\"big\";\"small\"", "big", 12)]
         public void NumberFormats(double value, string format, string expected, int expectedColor)
