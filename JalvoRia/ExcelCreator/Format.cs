@@ -2350,23 +2350,23 @@ namespace JalvoRia.ExcelCreator
                 {
                     x--;
                     n = ((int)sourceString[i] - '0');
+                    // b0: the current group of four digits has a digit whose group unit (万, 億,
+                    // 兆) is not written yet. A zero at the group's end writes the unit then; a
+                    // leading 1 left out (十 for 10) always writes its place.
                     if (n == 0 && (x % 4) == 0 || (n == 1 && dbNum != 2 && (x % 4) != 0))
                     {
-                        if (b0)
+                        if ((b0 || n == 1) && !string.IsNullOrEmpty(ssPlace[x]))
                         {
-                            ch[j++] = string.IsNullOrEmpty(ssPlace[x]) ? '〇' : ssPlace[x][0];
+                            ch[j++] = ssPlace[x][0];
                         }
-                        b0 = n == 0 ? (true) : (false);
+                        b0 = n == 1;
                     }
                     else if (n != 0)
                     {
                         ch[j++] = ssNum[n][0];
                         if (x != 0)
                             ch[j++] = ssPlace[x][0];
-                        if (dbNum == 1)
-                            b0 = true;
-                        else
-                            b0 = ((x % 4) == 0) ? (false) : (true);
+                        b0 = ((x % 4) == 0) ? (false) : (true);
                     }
                 }
                 i++;

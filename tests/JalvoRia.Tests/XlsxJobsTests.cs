@@ -396,6 +396,8 @@ namespace JalvoRia.Tests
         [InlineData(12.5, "0.0\" kg\"", "12.5 kg", -1)]
         [InlineData(5, "[DBNum3]General", "５", -1)]
         [InlineData(10.05, "[DBNum1]General", "十.〇五", -1)]
+        [InlineData(120000000, "[DBNum1]General", "一億二千万", -1)]
+        [InlineData(110, "[DBNum1]General", "百十", -1)]
         // dates and times
         [InlineData(43586, "yyyy/m/d", "2019/5/1", -1)]
         [InlineData(43586.75, "yyyy-mm-dd hh:mm:ss", "2019-05-01 18:00:00", -1)]
