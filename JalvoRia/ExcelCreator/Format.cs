@@ -2399,11 +2399,9 @@ namespace JalvoRia.ExcelCreator
                     break;
                 case 1:
                     ssNum = ssNum1;
-                    ssNum[0] = "〇";
                     break;
                 default:
                     ssNum = ssNum2;
-                    ssNum[0] = "〇";
                     break;
             }
 
